@@ -416,12 +416,4 @@ Partial Class InsAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString turns DBNull and Nothing into an empty string before encoding. This lets
-    ''' every row value, nullable or not, go through here.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 End Class

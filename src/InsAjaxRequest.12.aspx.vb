@@ -17,13 +17,6 @@ Partial Public Class InsAjaxRequest
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string, so null fields render as
-    ''' empty text. Every database value put into the HTML goes through this encoder first.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-    ''' <summary>
     ''' Writes the whole dashboard into the response as one HTML fragment. FromDate and ToDate are
     ''' expected as dd/MM/yyyy. Status is passed to the data layer, and FilterBy picks which
     ''' sections and which rows are shown.

@@ -159,14 +159,6 @@ Partial Public Class InsAjaxRequest
     End Function
 
     ''' <summary>
-    ''' JavaScript-encode first, then attribute-encode, because the browser HTML-decodes the onclick
-    ''' attribute before parsing it as script. A null or DBNull value becomes an empty string.
-    ''' </summary>
-    Private Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
-
-    ''' <summary>
     ''' Each match is replaced by the typed word rather than the matched text, so the displayed case
     ''' follows the input. For example, text "ABC12" with word "c1" gives
     ''' "AB&lt;span&gt;c1&lt;/span&gt;2". All text outside the spans is HTML-encoded.

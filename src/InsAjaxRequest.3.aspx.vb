@@ -21,10 +21,6 @@ Partial Public Class InsAjaxRequest
         Return System.Web.HttpUtility.HtmlEncode(Convert.ToString(value))
     End Function
 
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
-    End Function
-
     ''' <summary>
     ''' Returns HTML-encoded text with every case-insensitive occurrence of word wrapped in a red
     ''' span. Example: text "Al Noor", word "noor" gives "Al &lt;span

@@ -296,37 +296,5 @@ Partial Class InsAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Turns a column value into the body of a single-quoted JavaScript argument inside onclick.
-    ''' Convert.ToString maps DBNull to an empty string, so a null column becomes ''.
-    ''' </summary>
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.JavaScriptStringEncode(Convert.ToString(value))
-    End Function
-
-    ''' <summary>
-    ''' Builds the visible text of one list item. Every case-insensitive occurrence of sWord is
-    ''' wrapped in a red span, and everything else is HTML-encoded. For text "ABC ab" and sWord "ab"
-    ''' the result is a span with "ab", then "C ", then a second span with "ab".
-    ''' </summary>
-    Private Shared Function HighlightMatch(ByVal text As String, ByVal sWord As String) As String
-        Dim result As New StringBuilder
-        Dim lastIndex As Integer = 0
-        If Not String.IsNullOrEmpty(sWord) Then
-            ' Regex.Escape makes the typed word match literally, so "a.b" does not match "axb".
-            ' Matches do not overlap and are taken left to right.
-            For Each m As Match In Regex.Matches(text, Regex.Escape(sWord), RegexOptions.IgnoreCase)
-                result.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex, m.Index - lastIndex)))
-                ' The span holds the encoded sWord rather than the matched slice, so the
-                ' highlighted part shows the casing the user typed.
-                result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
-                lastIndex = m.Index + m.Length
-            Next
-        End If
-        ' With an empty or null sWord the loop is skipped, and the whole text is appended encoded
-        ' with no highlight.
-        result.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex)))
-        Return result.ToString
-    End Function
 #End Region
 End Class

@@ -19,17 +19,6 @@ Partial Public Class InsAjaxRequest
     Implements System.Web.SessionState.IRequiresSessionState
 
     ''' <summary>
-    ''' Returns "" for Nothing and DBNull, otherwise the HTML-encoded text. Row values written into
-    ''' cell text and quoted attributes go through it.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        If value Is Nothing OrElse IsDBNull(value) Then
-            Return ""
-        End If
-        Return HttpUtility.HtmlEncode(value.ToString())
-    End Function
-
-    ''' <summary>
     ''' Writes one HTML fragment straight to the response: a pending table, a processed table and a
     ''' summary panel. FromDate and ToDate are "dd/MM/yyyy" strings. Status goes to the data layer.
     ''' FilterBy is "ALL" or a four-letter page code whose first letter is a PreReqStatus value,

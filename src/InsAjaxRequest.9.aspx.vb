@@ -11,25 +11,6 @@ Partial Public Class InsAjaxRequest
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Returns the text HTML-encoded, with each match of the word wrapped in a red span.
-    ''' </summary>
-    Private Shared Function HighlightMatch(ByVal text As String, ByVal word As String) As String
-        Dim sb As New Text.StringBuilder
-        Dim last As Integer = 0
-        ' Regex.Escape makes the typed text match literally, so characters like "." or "(" are not
-        ' read as patterns. Matching ignores case.
-        For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
-            sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            ' The span shows the typed word, not the text's own letters. For "apo" in "APOLLO",
-            ' the output is a red "apo" followed by "LLO".
-            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(word)).Append("</span>")
-            last = m.Index + m.Length
-        Next
-        sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))
-        Return sb.ToString()
-    End Function
-
-    ''' <summary>
     ''' Encoding order matters: the value sits in a JavaScript string inside an HTML attribute. The
     ''' browser decodes the attribute first and then parses the script, so JavaScript encoding goes
     ''' on the inside.

@@ -58,7 +58,7 @@ Partial Class InsAjaxRequest
 
         Try
             HospSetObj = SetBlobj.GetHospitalSettings()
-            Dim web As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+            Dim web As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
             Dim dtweb As Data.DataTable
             dtweb = web.Getweblink()
             ' A null weblink stops the whole page, since every approval-file link is built on it.

@@ -269,9 +269,4 @@ Partial Public Class InsAjaxRequest
         End Try
     End Sub
 
-    Private Function HighlightWord(text As String, word As String) As String
-        Dim highlighted As String = "<span style='color:red'>" & HttpUtility.HtmlEncode(word) & "</span>"
-        Return Regex.Replace(text, Regex.Escape(word), Function(m As Match) highlighted, RegexOptions.IgnoreCase)
-    End Function
-
 End Class
