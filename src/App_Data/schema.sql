@@ -30,8 +30,43 @@ CREATE TABLE PATIENT (
   PTC_PHOTO VARCHAR2(100)
 );
 
+-- Masters that the look-ups and the request lists share.
+CREATE TABLE TPA (
+  TP_CODE VARCHAR2(10) PRIMARY KEY,
+  TPC_NAME VARCHAR2(100) NOT NULL
+);
+
+CREATE TABLE INSURANCE_COMPANY (
+  IN_CODE VARCHAR2(10) PRIMARY KEY,
+  INC_DESC VARCHAR2(100) NOT NULL,
+  TP_CODE VARCHAR2(10)
+);
+
+CREATE TABLE POLICY (
+  PO_CODE VARCHAR2(10) PRIMARY KEY,
+  POC_NAME VARCHAR2(100) NOT NULL,
+  IN_CODE VARCHAR2(10)
+);
+
+CREATE TABLE DOCTOR (
+  DO_CODE VARCHAR2(10) PRIMARY KEY,
+  DOC_NAME VARCHAR2(100) NOT NULL,
+  HO_CODE VARCHAR2(10)
+);
+
 -- Look-ups (issue: look-up lists)
 
--- Requests (issue: pre-approval requests and dashboards)
+-- Files attached to requests: IDC_DOCTYPE is 'Procedure' or 'Preapproval', IDC_REFSLNO the request.
+CREATE TABLE INS_DOCUMENT (
+  IDN_SLNO NUMBER(10) PRIMARY KEY,
+  IDC_REFSLNO VARCHAR2(20) NOT NULL,
+  IDC_DOCTYPE VARCHAR2(20) NOT NULL,
+  IDC_FILEPATH VARCHAR2(200),
+  IDD_DATE DATE NOT NULL
+);
+
+-- Procedure requests (issue: pre-approval requests and dashboards)
+
+-- Surgery, pre-requests and pre-approvals (issue: pre-approval requests and dashboards)
 
 -- E-claim and reimbursement (issue: e-claim files and bills)

@@ -16,20 +16,16 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' The files attached to a request in the date range. The procedure screens pass "" as the
+        ''' document type, which stands for their own type, "Procedure".
+        ''' </summary>
         Public Function GetApproveFile_detl(ByVal sSlno As String, ByVal dFrom As Date, ByVal dTo As Date, ByVal sDocType As String) As DataTable
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function GetSurgeryRequests(ByVal sStatus As String, ByVal sReqType As String, ByVal sTpa As String, ByVal sInsurance As String, ByVal sDoctor As String, ByVal dFrom As Date, ByVal dTo As Date, ByVal sBookingNo As String, ByVal sPtNo As String) As DataTable
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function GetInsurancePreRequestList(ByVal dFrom As Date, ByVal dTo As Date, ByVal sStatus As String, ByVal sPtNo As String) As DataTable
-            Throw New NotImplementedException()
-        End Function
-
-        Public Function GetPreapprovalRequestList(ByVal dFrom As Date, ByVal dTo As Date, ByVal sStatus As String, ByVal sInsurance As String, ByVal sTpa As String, ByVal sPtNo As String) As DataTable
-            Throw New NotImplementedException()
+            If sDocType = "" Then sDocType = "Procedure"
+            Return objDb.GetDataTable("SELECT IDC_FILEPATH FROM INS_DOCUMENT WHERE IDC_REFSLNO = @SLNO AND IDC_DOCTYPE = @DOCTYPE" &
+                                      " AND DATE(IDD_DATE) BETWEEN @FDATE AND @TDATE ORDER BY IDN_SLNO",
+                                      New MySqlParameter("@SLNO", sSlno), New MySqlParameter("@DOCTYPE", sDocType),
+                                      New MySqlParameter("@FDATE", dFrom.Date), New MySqlParameter("@TDATE", dTo.Date))
         End Function
 
     End Class
