@@ -32,7 +32,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' LogFolder setting names.
         ''' </summary>
         Public Sub AddToLogFile(ByVal sMessage As String, ByVal ex As Exception, Optional ByVal sModule As String = "", Optional ByVal sUser As String = "")
-            Dim sFolder As String = ConfigurationManager.AppSettings("LogFolder")
+            Dim sFolder As String = Path.Combine(HttpRuntime.AppDomainAppPath, ConfigurationManager.AppSettings("LogFolder"))
             Directory.CreateDirectory(sFolder)
             File.AppendAllText(Path.Combine(sFolder, "Log_" & Date.Today.ToString("yyyyMMdd") & ".txt"),
                                Date.Now.ToString("dd/MM/yyyy HH:mm:ss") & " " & sModule & " " & sUser & " " & sMessage & Environment.NewLine & Convert.ToString(ex) & Environment.NewLine)
