@@ -70,3 +70,62 @@ CREATE TABLE INS_DOCUMENT (
 -- Surgery, pre-requests and pre-approvals (issue: pre-approval requests and dashboards)
 
 -- E-claim and reimbursement (issue: e-claim files and bills)
+-- Remittance files uploaded from the e-claim portal. ECF_STATUS 1 = a resubmission file, any other
+-- value a submission file; ECF_DATE is the upload date (shown as the submission or resubmission date).
+CREATE TABLE EC_FILE (
+  ECF_SLNO NUMBER(10) PRIMARY KEY,
+  ECF_REMNO VARCHAR2(30) NOT NULL,
+  ECF_FILENAME VARCHAR2(200) NOT NULL,
+  ECF_DATE DATE NOT NULL,
+  ECF_STATUS NUMBER(1) NOT NULL,
+  ECF_NETAMT NUMBER(14,2),
+  ECF_PAIDAMT NUMBER(14,2),
+  ECF_REJAMT NUMBER(14,2),
+  ECF_CLAIMCOUNT NUMBER(6)
+);
+
+-- Bills held back from an e-claim submission (EHB_MODE 'S') or resubmission ('R').
+CREATE TABLE EC_HELD_BILL (
+  EHB_SLNO NUMBER(10) PRIMARY KEY,
+  EHB_MODE CHAR(1) NOT NULL,
+  IN_CODE VARCHAR2(10) NOT NULL,
+  TP_CODE VARCHAR2(10),
+  PO_CODE VARCHAR2(10),
+  PT_NO VARCHAR2(10) NOT NULL,
+  EHB_INVNO VARCHAR2(20) NOT NULL,
+  EHB_INVDATE DATE NOT NULL,
+  EHB_AMOUNT NUMBER(14,2)
+);
+
+-- Claim submission batches: made on ECS_DATE, sent to the payer on ECS_SUBMITDATE (empty until sent).
+CREATE TABLE EC_SUBMISSION (
+  ECS_SUBNO VARCHAR2(20) PRIMARY KEY,
+  ECS_DHPONO VARCHAR2(30),
+  TP_CODE VARCHAR2(10),
+  IN_CODE VARCHAR2(10),
+  ECS_BILLCOUNT NUMBER(6),
+  ECS_AMOUNT NUMBER(14,2),
+  ECS_DATE DATE NOT NULL,
+  ECS_SUBMITDATE DATE
+);
+
+-- Reimbursement of a bill by the insurer. RIC_STATUS: R requested, C processed (cheque),
+-- A acknowledged, Y returned. Each stage has its date.
+CREATE TABLE INS_REIMBURSEMENT (
+  RIC_SLNO NUMBER(10) PRIMARY KEY,
+  RI_NO VARCHAR2(20) NOT NULL,
+  RID_DATE DATE NOT NULL,
+  PT_NO VARCHAR2(10) NOT NULL,
+  BILLSLNO NUMBER(10),
+  BILLNO VARCHAR2(20) NOT NULL,
+  BILLDATE DATE NOT NULL,
+  BLTYPE VARCHAR2(3) NOT NULL,
+  DO_CODE VARCHAR2(10),
+  CREDIT NUMBER(14,2),
+  RIC_STATUS CHAR(1) NOT NULL,
+  RID_RECVDDATE DATE NOT NULL,
+  RID_CHEQUEDATE DATE,
+  RID_ACKDATE DATE,
+  RID_RETURNDATE DATE,
+  RID_DUEDATE DATE
+);
