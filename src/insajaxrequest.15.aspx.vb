@@ -122,7 +122,7 @@ Partial Public Class InsAjaxRequest
         ' The bill number is passed as empty here, so this table holds every bill in the date
         ' window. The bill filter is then applied in memory through Select in the request loop and
         ' the Requests count.
-        dtBills = objInsBLL.GetBillDetailsIndmode(dtPattemDate, dtPeriodToDate, pt_no, pt_name, "", "SEL", typ, "Y", "", "Y")
+        dtBills = objInsBLL.GetBillDetailsIndmode(dtPattemDate, dtPeriodToDate, pt_no, pt_name, "", bill_type, typ, "Y", "", "Y")
 
 
         Dim dv As New DataView(dtBills)
@@ -261,7 +261,7 @@ Partial Public Class InsAjaxRequest
             End If
             ' Unlike the first fetch, this one passes bill_no, so the processed/acknowledged table
             ' is also narrowed by bill at query time.
-            dtBills = objInsBLL.GetBillDetailsIndmode(dtPattemDate, dtPeriodToDate, pt_no, pt_name, bill_no, "SEL", typ, "Y", "", "Y")
+            dtBills = objInsBLL.GetBillDetailsIndmode(dtPattemDate, dtPeriodToDate, pt_no, pt_name, bill_no, bill_type, typ, "Y", "", "Y")
 
             Dim dv2 As New DataView(dtBills)
             dv2.Sort = "RID_RECVDDATE desc"
