@@ -66,6 +66,44 @@ CREATE TABLE INS_DOCUMENT (
 );
 
 -- Procedure requests (issue: pre-approval requests and dashboards)
+-- INC_CLOSE: N not sent, I/E internal query asked/replied (the pending list); S sent,
+-- Q/D/W external query asked/replied/submitted, R rejected, Y completed (the sent list).
+-- IQC_QUERYASKTO: I insurance, D doctor, N nurse. INS_VIPTYPE: VI or VV.
+CREATE TABLE INS_PROCEDURE_REQUEST (
+  INC_SLNO VARCHAR2(20) PRIMARY KEY,
+  PT_NO VARCHAR2(10) NOT NULL,
+  INS_DATE DATE NOT NULL,
+  INS_SENDDATE DATE,
+  INS_COMPDATE DATE,
+  TP_CODE VARCHAR2(10),
+  IN_CODE VARCHAR2(10),
+  DO_CODE VARCHAR2(10),
+  INS_POLICYNO VARCHAR2(30),
+  INS_IPOP VARCHAR2(2),
+  INS_VIPTYPE VARCHAR2(2),
+  INS_PRIORITY CHAR(1),
+  INC_CLOSE CHAR(1) DEFAULT 'N' NOT NULL,
+  IQC_QUERYASKTO CHAR(1),
+  INN_RESUBCOUNT NUMBER(3) DEFAULT 0 NOT NULL,
+  INS_CLAIMFORM VARCHAR2(200),
+  KEY (INS_DATE)
+);
+
+-- The procedures of a request. INS_MARK: N pending, Y approved, R rejected, X not required.
+CREATE TABLE INS_PROCEDURE_LINE (
+  PRN_SLNO NUMBER(10) PRIMARY KEY,
+  INC_SLNO VARCHAR2(20) NOT NULL,
+  PDC_DESC VARCHAR2(200) NOT NULL,
+  PRN_QTY NUMBER(5) DEFAULT 1 NOT NULL,
+  SCN_OPRATE NUMBER(12,2),
+  SCN_DISCOUNTPER NUMBER(5,2),
+  INS_MARK CHAR(1) DEFAULT 'N' NOT NULL,
+  INS_APPDATE DATE,
+  INS_APPCODE VARCHAR2(30),
+  INS_EXPDATE DATE,
+  INS_REMARKS VARCHAR2(200),
+  KEY (INC_SLNO)
+);
 
 -- Surgery, pre-requests and pre-approvals (issue: pre-approval requests and dashboards)
 
