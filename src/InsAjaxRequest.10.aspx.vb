@@ -58,6 +58,7 @@ Partial Class InsAjaxRequest
             FilterBy = "ALL"
         End If
         Try
+            HospitalDto = bllSettings.GetHospitalSettings()
             tblITM = New DataTable
             tblReq = New DataTable
             ' An empty or unparsable from date falls back to today. The to date is resolved after
@@ -143,7 +144,7 @@ Partial Class InsAjaxRequest
                             strHtml.AppendLine("      <td style='width:10%;'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(tblReq.Rows(iTotal).Item("PTC_PTNAME")), "", StrConv(tblReq.Rows(iTotal).Item("PTC_PTNAME").ToString, VbStrConv.ProperCase, 0))) & "</td>")
                             strHtml.AppendLine("      <td style='width:5%;'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(tblReq.Rows(iTotal).Item("TPA_NAME")), "", StrConv(tblReq.Rows(iTotal).Item("TPA_NAME").ToString, VbStrConv.ProperCase, 0))) & "</td>")
                             strHtml.AppendLine("      <td style='width:10%;'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(tblReq.Rows(iTotal).Item("INC_DESC")), "", StrConv(tblReq.Rows(iTotal).Item("INC_DESC").ToString, VbStrConv.ProperCase, 0))) & "</td>")
-                            strHtml.AppendLine("      <td style='width:10%;'> " & HttpUtility.HtmlEncode(IIf(IsDBNull(tblReq.Rows(iTotal).Item("INC_DESC")), "", StrConv(tblReq.Rows(iTotal).Item("INC_DESC").ToString, VbStrConv.ProperCase, 0))) & "</td>")
+                            strHtml.AppendLine("      <td style='width:10%;'> " & HttpUtility.HtmlEncode(IIf(IsDBNull(tblReq.Rows(iTotal).Item("INS_DATE")), "", StrConv(tblReq.Rows(iTotal).Item("INS_DATE").ToString, VbStrConv.ProperCase, 0))) & "</td>")
                             For z As Integer = 0 To tblITM.Rows.Count - 1
                                 ' Every detail row after the first opens a new table row padded
                                 ' with seven empty cells. These match Sl#, Policy, Patient ID,

@@ -339,8 +339,8 @@ Partial Public Class InsAjaxRequest
     End Sub
 #End Region
     ''' <summary>
-    ''' Builds chart markup counting procedure requests by status for the Fdate..Tdate range, then
-    ''' loads surgery and pre-approval requests for the same range. Omitted dates mean today.
+    ''' Writes the chart of procedure requests by status for the Fdate..Tdate range, after also
+    ''' loading the surgery and pre-approval requests for that range. Omitted dates mean today.
     ''' </summary>
     Private Sub INS_DASHBOARD(Optional ByVal Fdate As String = "", Optional ByVal Tdate As String = "")
         Dim dtProcedureRequest As DataTable
@@ -396,13 +396,13 @@ Partial Public Class InsAjaxRequest
                 str.AppendLine("<set label='Pending' value='0' link='http://fusioncharts.com' />")
             End If
             Dim proa3() As DataRow = dtProcedureRequest.Select("INC_CLOSE='S'")
-            If proa2.Length > 0 Then
+            If proa3.Length > 0 Then
                 str.AppendLine("<set label='Sent' value='" & proa3.Length & "' link='http://fusioncharts.com' />")
             Else
                 str.AppendLine("<set label='Sent' value='0' link='http://fusioncharts.com' />")
             End If
             Dim proa1() As DataRow = dtProcedureRequest.Select("INC_CLOSE='Y'")
-            If proa2.Length > 0 Then
+            If proa1.Length > 0 Then
                 str.AppendLine("<set label='Completed' value='" & proa1.Length & "' link='http://fusioncharts.com' />")
             Else
                 str.AppendLine("<set label='Completed' value='0' link='http://fusioncharts.com' />")
@@ -424,6 +424,7 @@ Partial Public Class InsAjaxRequest
             dtSurgeryRequest = ObjInsBll.GetSurgeryRequests("ALL", "", "", "", "", reqDate, tReqDate, "", "")
 
             dtRoomTransferRequest = ObjInsBll.GetPreapprovalRequestList(CDate(Fdate), CDate(Tdate), "ALL", "", "", "")
+            Response.Write(str.ToString())
         Catch ex As Exception
             ' As in the reimbursement methods, any failure, including the reversed-range check, is
             ' logged with the method name and URL and not rethrown.

@@ -83,7 +83,7 @@ Partial Class InsAjaxRequest
                     ' chk holds the difference as text and is compared as a number below. Example:
                     ' day 5 with a range of 10 gives "-5", which takes the branch.
                     Dim chk As String = FromdateUn.Day - num
-                    FromdateUn = FromdateUn.AddDays(num)
+                    FromdateUn = FromdateUn.AddDays(-num)
                     If chk < 0 Then
                         Dim today = DateAdd(DateInterval.Day, -num, Now)
                         ' Formatting to dd/MM/yyyy and parsing back drops the time part of Now.
