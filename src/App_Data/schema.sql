@@ -55,6 +55,105 @@ CREATE TABLE DOCTOR (
 );
 
 -- Look-ups (issue: look-up lists)
+-- Columns of the shared masters that only the look-ups read (all nullable): the payer id that
+-- goes on claims, the scheme of a TPA or a policy, the kind of an insurance company (H = the
+-- hospital's own insurance; NULL = an ordinary insurer), whether its cards need online validation,
+-- the form of its member ids, whether it sells top-up cover, the kind of a policy and the
+-- speciality of a doctor.
+ALTER TABLE TPA ADD COLUMN TPC_PAYER VARCHAR2(20), ADD COLUMN SC_CODE VARCHAR2(10);
+ALTER TABLE INSURANCE_COMPANY ADD COLUMN INC_PAYER VARCHAR2(20), ADD COLUMN INC_TYPE CHAR(1),
+  ADD COLUMN INC_VALIDNREQ CHAR(1), ADD COLUMN INC_MEMIDFORMAT VARCHAR2(50), ADD COLUMN INC_TOPUP CHAR(1);
+ALTER TABLE POLICY ADD COLUMN POC_TYPE VARCHAR2(20), ADD COLUMN SC_CODE VARCHAR2(10);
+ALTER TABLE DOCTOR ADD COLUMN SP_CODE VARCHAR2(10);
+
+-- Schemes: SCC_VALIDATEDEPTMAXLIMIT (Y/N) whether the department maximum is checked,
+-- SCN_VALIDITYDAYS how long an approval under the scheme holds.
+CREATE TABLE SCHEME (
+  SC_CODE VARCHAR2(10) PRIMARY KEY,
+  SCC_DESC VARCHAR2(100) NOT NULL,
+  SCC_VALIDATEDEPTMAXLIMIT CHAR(1),
+  SCN_VALIDITYDAYS NUMBER(5)
+);
+
+CREATE TABLE INS_ORGANISATION (
+  OR_CODE VARCHAR2(10) PRIMARY KEY,
+  ORC_NAME VARCHAR2(100) NOT NULL
+);
+
+-- The insurances that a patient holds; IND_PTO is the date the cover ends.
+CREATE TABLE PATIENT_INSURANCE (
+  INS_SLNO NUMBER(10) PRIMARY KEY,
+  PT_NO VARCHAR2(10) NOT NULL,
+  TP_CODE VARCHAR2(10),
+  IN_CODE VARCHAR2(10) NOT NULL,
+  PO_CODE VARCHAR2(10),
+  INS_POLICYNO VARCHAR2(50),
+  IND_PFROM DATE,
+  IND_PTO DATE
+);
+
+-- Rejection categories of claims.
+CREATE TABLE REJECTION_CATEGORY (
+  RS_CODE VARCHAR2(10) PRIMARY KEY,
+  RSC_DESC VARCHAR2(200) NOT NULL
+);
+
+-- Rejection codes met at bill settlement, by type and status (the page asks for type D, status S).
+CREATE TABLE REJECTION_CODE (
+  RJC_CODE VARCHAR2(20) PRIMARY KEY,
+  RJC_DESC VARCHAR2(200),
+  RJC_TYPE CHAR(1) NOT NULL,
+  RJC_STATUS CHAR(1) NOT NULL
+);
+
+-- Customers (companies billed for patients) of each hospital; CUC_BLACKLISTED 'Y' = black-listed.
+CREATE TABLE CUSTOMER (
+  CU_CODE VARCHAR2(10) PRIMARY KEY,
+  CUC_NAME VARCHAR2(100) NOT NULL,
+  CUC_TYPE VARCHAR2(10),
+  CUC_BLACKLISTED CHAR(1),
+  HO_CODE VARCHAR2(10) NOT NULL
+);
+
+-- Beds; PT_NO is the patient in the bed now (NULL when it is free).
+CREATE TABLE BED (
+  BD_CODE VARCHAR2(10) PRIMARY KEY,
+  BDC_NO VARCHAR2(20) NOT NULL,
+  PT_NO VARCHAR2(10)
+);
+
+-- Diagnoses given at an out-patient visit (VSC_SLNO) or in an admission (IP_NO);
+-- PDN_STATUS 1 = primary, 2 = secondary.
+CREATE TABLE PATIENT_DIAGNOSIS (
+  PD_SLNO NUMBER(10) PRIMARY KEY,
+  PT_NO VARCHAR2(10) NOT NULL,
+  VSC_SLNO VARCHAR2(20),
+  IP_NO VARCHAR2(20),
+  DO_CODE VARCHAR2(10),
+  PDC_DIAGNOSIS VARCHAR2(200) NOT NULL,
+  ICD_CODE VARCHAR2(20),
+  PDN_STATUS NUMBER(1)
+);
+
+CREATE TABLE RELATION (
+  RE_CODE VARCHAR2(10) PRIMARY KEY,
+  REC_DESC VARCHAR2(100) NOT NULL
+);
+
+CREATE TABLE SPECIALITY (
+  SP_CODE VARCHAR2(10) PRIMARY KEY,
+  SPC_DESC VARCHAR2(100) NOT NULL
+);
+
+CREATE TABLE DISCOUNT_AUTHORITY (
+  DA_CODE VARCHAR2(10) PRIMARY KEY,
+  DAC_DESC VARCHAR2(100) NOT NULL
+);
+
+CREATE TABLE DISCOUNT_CATEGORY (
+  DC_CODE VARCHAR2(10) PRIMARY KEY,
+  DCC_DESC VARCHAR2(100) NOT NULL
+);
 
 -- Files attached to requests: IDC_DOCTYPE is 'Procedure' or 'Preapproval', IDC_REFSLNO the request.
 CREATE TABLE INS_DOCUMENT (
