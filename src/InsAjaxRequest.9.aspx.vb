@@ -101,7 +101,13 @@ Partial Public Class InsAjaxRequest
         oInsuranceBLL = New InsuranceBLL
 
         Try
-            dtBedDetail = oInsuranceBLL.GetBedDetails("")
+            dtBedDetail = oInsuranceBLL.GetBedDetails("", patientNo)
+            If dtBedDetail.Rows.Count > 0 Then BednoName.AppendLine("<Ul>")
+            For Each _drow As DataRow In dtBedDetail.Rows
+                BednoName.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertBed('" & JsArg(_drow("BDC_NO").ToString()) & "','" & JsArg(_drow("BD_CODE").ToString()) & "');"">" & HtmlText(_drow("BDC_NO")) & "</a></li>")
+            Next
+            If dtBedDetail.Rows.Count > 0 Then BednoName.AppendLine("</Ul>")
+            Response.Write(BednoName.ToString())
         Catch ex As Exception
             Dim _GenFx As New GenFunction
             _GenFx.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
