@@ -30,42 +30,45 @@ CREATE TABLE PATIENT (
   PTC_PHOTO VARCHAR2(100)
 );
 
--- Masters that the look-ups and the request lists share.
+-- Masters that the look-ups and the request lists share. The payer id goes on claims; SC_CODE is
+-- the scheme of a TPA or a policy; INC_TYPE is the kind of an insurance company (H = the hospital's
+-- own insurance; NULL = an ordinary insurer); INC_VALIDNREQ whether its cards need online
+-- validation, INC_MEMIDFORMAT the form of its member ids, INC_TOPUP whether it sells top-up cover;
+-- SP_CODE the speciality of a doctor.
 CREATE TABLE TPA (
   TP_CODE VARCHAR2(10) PRIMARY KEY,
-  TPC_NAME VARCHAR2(100) NOT NULL
+  TPC_NAME VARCHAR2(100) NOT NULL,
+  TPC_PAYER VARCHAR2(20),
+  SC_CODE VARCHAR2(10)
 );
 
 CREATE TABLE INSURANCE_COMPANY (
   IN_CODE VARCHAR2(10) PRIMARY KEY,
   INC_DESC VARCHAR2(100) NOT NULL,
-  TP_CODE VARCHAR2(10)
+  TP_CODE VARCHAR2(10),
+  INC_PAYER VARCHAR2(20),
+  INC_TYPE CHAR(1),
+  INC_VALIDNREQ CHAR(1),
+  INC_MEMIDFORMAT VARCHAR2(50),
+  INC_TOPUP CHAR(1)
 );
 
 CREATE TABLE POLICY (
   PO_CODE VARCHAR2(10) PRIMARY KEY,
   POC_NAME VARCHAR2(100) NOT NULL,
-  IN_CODE VARCHAR2(10)
+  IN_CODE VARCHAR2(10),
+  POC_TYPE VARCHAR2(20),
+  SC_CODE VARCHAR2(10)
 );
 
 CREATE TABLE DOCTOR (
   DO_CODE VARCHAR2(10) PRIMARY KEY,
   DOC_NAME VARCHAR2(100) NOT NULL,
-  HO_CODE VARCHAR2(10)
+  HO_CODE VARCHAR2(10),
+  SP_CODE VARCHAR2(10)
 );
 
 -- Look-ups (issue: look-up lists)
--- Columns of the shared masters that only the look-ups read (all nullable): the payer id that
--- goes on claims, the scheme of a TPA or a policy, the kind of an insurance company (H = the
--- hospital's own insurance; NULL = an ordinary insurer), whether its cards need online validation,
--- the form of its member ids, whether it sells top-up cover, the kind of a policy and the
--- speciality of a doctor.
-ALTER TABLE TPA ADD COLUMN TPC_PAYER VARCHAR2(20), ADD COLUMN SC_CODE VARCHAR2(10);
-ALTER TABLE INSURANCE_COMPANY ADD COLUMN INC_PAYER VARCHAR2(20), ADD COLUMN INC_TYPE CHAR(1),
-  ADD COLUMN INC_VALIDNREQ CHAR(1), ADD COLUMN INC_MEMIDFORMAT VARCHAR2(50), ADD COLUMN INC_TOPUP CHAR(1);
-ALTER TABLE POLICY ADD COLUMN POC_TYPE VARCHAR2(20), ADD COLUMN SC_CODE VARCHAR2(10);
-ALTER TABLE DOCTOR ADD COLUMN SP_CODE VARCHAR2(10);
-
 -- Schemes: SCC_VALIDATEDEPTMAXLIMIT (Y/N) whether the department maximum is checked,
 -- SCN_VALIDITYDAYS how long an approval under the scheme holds.
 CREATE TABLE SCHEME (

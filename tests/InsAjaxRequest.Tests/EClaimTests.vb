@@ -28,10 +28,10 @@ Public Class EClaimTests
         Execute("DELETE FROM POLICY WHERE PO_CODE IN ('EP1', 'EP2')")
         Execute("DELETE FROM DOCTOR WHERE DO_CODE IN ('ED1', 'ED2')")
         Execute("INSERT INTO PATIENT VALUES ('0000000501', 'Mr.', 'ali hassan', 'M', NULL, NULL, NULL), ('0000000502', 'Mrs', 'sara al mansoori', 'F', NULL, NULL, NULL)")
-        Execute("INSERT INTO TPA VALUES ('ET1', 'NEXTCARE TPA'), ('ET2', 'NAS ADMIN')")
-        Execute("INSERT INTO INSURANCE_COMPANY VALUES ('EI1', 'OMAN INSURANCE', 'ET1'), ('EI2', 'DAMAN', 'ET2')")
-        Execute("INSERT INTO POLICY VALUES ('EP1', 'Gold Plan', 'EI1'), ('EP2', 'Basic Plan', 'EI2')")
-        Execute("INSERT INTO DOCTOR VALUES ('ED1', 'Dr Sam Lee', '01'), ('ED2', 'Dr Rana Aziz', '01')")
+        Execute("INSERT INTO TPA (TP_CODE, TPC_NAME) VALUES ('ET1', 'NEXTCARE TPA'), ('ET2', 'NAS ADMIN')")
+        Execute("INSERT INTO INSURANCE_COMPANY (IN_CODE, INC_DESC, TP_CODE) VALUES ('EI1', 'OMAN INSURANCE', 'ET1'), ('EI2', 'DAMAN', 'ET2')")
+        Execute("INSERT INTO POLICY (PO_CODE, POC_NAME, IN_CODE) VALUES ('EP1', 'Gold Plan', 'EI1'), ('EP2', 'Basic Plan', 'EI2')")
+        Execute("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, HO_CODE) VALUES ('ED1', 'Dr Sam Lee', '01'), ('ED2', 'Dr Rana Aziz', '01')")
     End Sub
 
     ' ---- Remittance files ----

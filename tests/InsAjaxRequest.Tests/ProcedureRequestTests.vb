@@ -17,11 +17,11 @@ Public Class ProcedureRequestTests
         Execute("INSERT INTO PATIENT VALUES ('0000000701', 'Mr.', 'ali hassan', 'M', @p0, NULL, 'p701.jpg')", Date.Today.AddYears(-30).AddDays(-3))
         Execute("INSERT INTO PATIENT VALUES ('0000000702', 'Mrs', 'sara khan', 'F', NULL, NULL, NULL)")
         Execute("DELETE FROM TPA WHERE TP_CODE IN ('PRT1', 'PRT2')")
-        Execute("INSERT INTO TPA VALUES ('PRT1', 'gulf tpa'), ('PRT2', 'other tpa')")
+        Execute("INSERT INTO TPA (TP_CODE, TPC_NAME) VALUES ('PRT1', 'gulf tpa'), ('PRT2', 'other tpa')")
         Execute("DELETE FROM INSURANCE_COMPANY WHERE IN_CODE IN ('PRI1', 'PRI2')")
-        Execute("INSERT INTO INSURANCE_COMPANY VALUES ('PRI1', 'oman insurance', 'PRT1'), ('PRI2', 'other insurance', 'PRT2')")
+        Execute("INSERT INTO INSURANCE_COMPANY (IN_CODE, INC_DESC, TP_CODE) VALUES ('PRI1', 'oman insurance', 'PRT1'), ('PRI2', 'other insurance', 'PRT2')")
         Execute("DELETE FROM DOCTOR WHERE DO_CODE IN ('PRD1', 'PRD2')")
-        Execute("INSERT INTO DOCTOR VALUES ('PRD1', 'dr salim', '01'), ('PRD2', 'dr other', '01')")
+        Execute("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, HO_CODE) VALUES ('PRD1', 'dr salim', '01'), ('PRD2', 'dr other', '01')")
     End Sub
 
     Private Shared Sub AddRequest(slno As String, ptNo As String, status As String, reqDate As Date,
