@@ -40,12 +40,12 @@ Partial Class InsAjaxRequest
         Dim ActionParam As String = ""
         iCount = 0
         objSettingBLL = New SettingsBLL
-        objHosp = New HospitalSettingsDto
         objRefBLL = New ReferenceBLL
         objInvBLL = New InvestigationBLL
         objDocDBL = New DoctorBLL
         objMenu = New MenuBLL
         Try
+            objHosp = objSettingBLL.GetHospitalSettings()
             Dim drPending As DataRow
             Dim sRedirectURL As String
             Dim sSubModule As Object
@@ -82,7 +82,7 @@ Partial Class InsAjaxRequest
             End If
             ' The pending query gets the status with a "P" prefix, so the default "All" is passed
             ' as "PAll". The processed query passes Status unchanged.
-            dtPending = objInsBLL.GetSurgeryRequests(("P" + Status), "", TPA, Insurance, "", dtSelectedDate, dtServiceDate, "", "")
+            dtPending = objInsBLL.GetSurgeryRequests(("P" + Status), "", TPA, Insurance, Doctor, dtSelectedDate, dtServiceDate, "", "")
             sb.AppendLine("<div id='DivDashBoardOP' style='width:100%;margin-top: -2%' class='LGShadow' >")
             sb.AppendLine("   	<div id='DivRight1' class='Sidetab' style='display:none'   >Summary Information</div>")
             ' FilterBy is a two-letter code whose first letter is a status. "PS", "IS" and "ES"
@@ -156,14 +156,14 @@ Partial Class InsAjaxRequest
                         sAge = sAge & "<span style='color:orangered;'>" & drPending("DayAge") & "</span>" & "D"
                     End If
                     If Not IsDBNull(drPending("SRC_DESC")) Then
-                        ' ProperCase turns "KNEE REPLACEMENT" into "Knee Replacement". The full
-                        ' proper-cased text goes into the title and the cell shows the first 20
-                        ' characters followed by "...".
+                        ' ProperCase turns "KNEE REPLACEMENT" into "Knee Replacement". A text over
+                        ' 20 characters goes whole into the title and the cell shows the first 20
+                        ' followed by "..."; a shorter one is shown in full.
                         Dim str As String = StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase).ToString()
                         If str.Length > 20 Then
                             sb.AppendLine("<td title='" & HtmlText(StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(str.Substring(0, 20)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px'></td>")
+                            sb.AppendLine("<td>" & HtmlText(str) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
@@ -171,12 +171,12 @@ Partial Class InsAjaxRequest
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(drPending("TPA_NAME")) Then
                         Dim str As String = StrConv(drPending("TPA_NAME"), VbStrConv.ProperCase).ToString()
-                        ' The TPA cell shows the first 5 characters plus "..." and keeps the full
-                        ' name in the title.
+                        ' A TPA name over 5 characters shows its first 5 plus "..." and keeps the
+                        ' full name in the title; a shorter one is shown in full.
                         If str.Length > 5 Then
                             sb.AppendLine("<td title='" & HtmlText(StrConv(drPending("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlText(str.Substring(0, 5)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px'></td>")
+                            sb.AppendLine("<td>" & HtmlText(str) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
@@ -184,12 +184,12 @@ Partial Class InsAjaxRequest
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(drPending("INC_DESC")) Then
                         Dim str As String = StrConv(drPending("INC_DESC"), VbStrConv.ProperCase).ToString()
-                        ' The insurer cell shows the first 8 characters plus "..." and keeps the
-                        ' full name in the title.
+                        ' An insurer name over 8 characters shows its first 8 plus "..." and keeps
+                        ' the full name in the title; a shorter one is shown in full.
                         If str.Length > 8 Then
                             sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(drPending("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(str.Substring(0, 8)) & "...</td>")
                         Else
-                            sb.AppendLine("<td style='width:5px'></td>")
+                            sb.AppendLine("<td>" & HtmlText(str) & "</td>")
                         End If
                     Else
                         sb.AppendLine("<td style='width:5px'></td>")
@@ -258,7 +258,7 @@ Partial Class InsAjaxRequest
                 sb.AppendLine("    </div>")
             End If
             ' This result is fetched even when FilterBy shows only the pending section.
-            dt = objInsBLL.GetSurgeryRequests(Status, "", TPA, Insurance, "", dtSelectedDate, dtServiceDate, "", "")
+            dt = objInsBLL.GetSurgeryRequests(Status, "", TPA, Insurance, Doctor, dtSelectedDate, dtServiceDate, "", "")
 
             If FilterBy = "ALL" Or FilterBy = "SS" Or FilterBy = "AS" Or FilterBy = "RS" Or FilterBy = "QS" Or FilterBy = "DS" Or FilterBy = "WS" Then
                 sb.AppendLine("   <h1>Surgery List" & IIf(FilterBy = "ALL", "", "") & "</h1>")

@@ -27,7 +27,7 @@ Partial Public Class InsAjaxRequest
 
         Dim objGen As New GenFunction
         Dim objSetBll As New SettingsBLL
-        Dim hospitalBll As New HospitalSettingsDto
+        Dim hospitalBll As HospitalSettingsDto
         Dim objRef As New ReferenceBLL
         Dim invBll As New InvestigationBLL
         Dim insBll As New InsuranceBLL
@@ -42,6 +42,7 @@ Partial Public Class InsAjaxRequest
         Dim docbll As New DoctorBLL
         Dim dt As New DataTable
         Try
+            hospitalBll = objSetBll.GetHospitalSettings()
             Dim OutPatDT As New DataTable
             ' An empty or unparseable start date falls back to today rather than failing, so the
             ' page always has a range to query.

@@ -86,10 +86,10 @@ Partial Class InsAjaxRequest
 
                         ' Worked example: on the 10th with a range of 30, Perioddt = 10 - 30 =
                         ' -20, so the branch below sets the start to 30 days before now. On the
-                        ' 25th with a range of 7, Perioddt = 18, so the start stays at today plus
+                        ' 25th with a range of 7, Perioddt = 18, so the start stays at today minus
                         ' 7 days.
                         Perioddt = FromDateD.Day - str
-                        FromDateD = FromDateD.AddDays(str)
+                        FromDateD = FromDateD.AddDays(-str)
 
                         If Perioddt < 0 Then
                             [cdate] = DateAdd(DateInterval.Day, -str, Now())
@@ -268,7 +268,7 @@ Partial Class InsAjaxRequest
                             htmlSb.AppendLine("<td title='" & HttpUtility.HtmlEncode(StrConv(rRow("SRC_DESC"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(SrcName.Substring(0, 20)) & "...</td>")
                         Else
 
-                            htmlSb.AppendLine("<td style='width:5px'></td>")
+                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(SrcName) & "</td>")
                         End If
 
                     Else
@@ -286,7 +286,7 @@ Partial Class InsAjaxRequest
                         Else
 
 
-                            htmlSb.AppendLine("<td style='width:5px'></td>")
+                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(TPANAME1) & "</td>")
                         End If
                     Else
 
@@ -305,7 +305,7 @@ Partial Class InsAjaxRequest
                         Else
 
 
-                            htmlSb.AppendLine("<td style='width:5px'></td>")
+                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(InsName2) & "</td>")
                         End If
                     Else
 

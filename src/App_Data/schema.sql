@@ -68,5 +68,54 @@ CREATE TABLE INS_DOCUMENT (
 -- Procedure requests (issue: pre-approval requests and dashboards)
 
 -- Surgery, pre-requests and pre-approvals (issue: pre-approval requests and dashboards)
+-- Surgery requests: one per theatre booking. INS_STATUS P Pending, I Int. Query Asked,
+-- E Int. Query Replied (the pending list); S Sent, A Approved, R Rejected, Q Ext. Query Asked,
+-- D Ext. Query Replied, W Ext. Query Submitted. PTYPE VI/VV marks a VIP/VVIP patient.
+CREATE TABLE INS_SURGERYREQ (
+  TB_SLNO NUMBER(10) PRIMARY KEY,
+  PT_NO VARCHAR2(10) NOT NULL,
+  TP_CODE VARCHAR2(10),
+  IN_CODE VARCHAR2(10),
+  DO_CODE VARCHAR2(10),
+  SRC_DESC VARCHAR2(200),
+  NSC_DESC VARCHAR2(100),
+  PTYPE VARCHAR2(2),
+  TBD_DATE DATE,
+  BKD_DATE DATE NOT NULL,
+  INS_STATUS CHAR(1) NOT NULL,
+  REQTYPE CHAR(1),
+  IQC_QUERYASKTO CHAR(1),
+  SFILEPATH VARCHAR2(200),
+  APPRFILEPATH VARCHAR2(200)
+);
+
+-- Pre-approval requests (pre-requests), with their extension. IPA_STATUS as INS_STATUS above,
+-- with N Pending in place of P. An extension is asked when IPA_EXREQDATE is set.
+CREATE TABLE INS_PREAPPROVAL (
+  IPA_SLNO NUMBER(10) PRIMARY KEY,
+  PT_NO VARCHAR2(10) NOT NULL,
+  TP_CODE VARCHAR2(10),
+  IN_CODE VARCHAR2(10),
+  PO_CODE VARCHAR2(10),
+  IPA_POLICYNO VARCHAR2(30),
+  DO_CODE VARCHAR2(10),
+  IPA_BEDNO VARCHAR2(20),
+  IPA_PTYPE VARCHAR2(2),
+  IPA_DAYS NUMBER(5),
+  IPA_REQDATE DATE NOT NULL,
+  IPA_REQAMT NUMBER(12,2),
+  IPA_STATUS CHAR(1) NOT NULL,
+  IPA_QUERYASKTO CHAR(1),
+  IPA_APPRDATE DATE,
+  IPA_APPRCODE VARCHAR2(30),
+  IPA_APPRAMT NUMBER(12,2),
+  IPA_EXDAYS NUMBER(5),
+  IPA_EXREQDATE DATE,
+  IPA_EXREQAMT NUMBER(12,2),
+  IPA_EXAPPRDATE DATE,
+  IPA_EXAPPRCODE VARCHAR2(30),
+  IPA_EXAPPRAMT NUMBER(12,2),
+  IPA_REMARKS VARCHAR2(200)
+);
 
 -- E-claim and reimbursement (issue: e-claim files and bills)
