@@ -29,10 +29,10 @@ Public Class SurgeryPreRequestTests
         Execute("DELETE FROM DOCTOR WHERE DO_CODE IN ('SDO1', 'SDO2')")
         Execute("INSERT INTO PATIENT VALUES ('0000000701', 'Mr.', 'john smith', 'M', @p0, NULL, 'p701.jpg')", Today.AddYears(-40))
         Execute("INSERT INTO PATIENT VALUES ('0000000702', 'Mrs', 'mary jones', 'F', NULL, NULL, NULL)")
-        Execute("INSERT INTO TPA VALUES ('STP1', 'MEDASSIST TPA'), ('STP2', 'ABC')")
-        Execute("INSERT INTO INSURANCE_COMPANY VALUES ('SIN1', 'NATIONAL INSURANCE', 'STP1'), ('SIN2', 'XYZ', 'STP2')")
-        Execute("INSERT INTO POLICY VALUES ('SPO1', 'GOLD PLAN', 'SIN1')")
-        Execute("INSERT INTO DOCTOR VALUES ('SDO1', 'DR HOUSE', '01'), ('SDO2', 'DR WHO', '01')")
+        Execute("INSERT INTO TPA (TP_CODE, TPC_NAME) VALUES ('STP1', 'MEDASSIST TPA'), ('STP2', 'ABC')")
+        Execute("INSERT INTO INSURANCE_COMPANY (IN_CODE, INC_DESC, TP_CODE) VALUES ('SIN1', 'NATIONAL INSURANCE', 'STP1'), ('SIN2', 'XYZ', 'STP2')")
+        Execute("INSERT INTO POLICY (PO_CODE, POC_NAME, IN_CODE) VALUES ('SPO1', 'GOLD PLAN', 'SIN1')")
+        Execute("INSERT INTO DOCTOR (DO_CODE, DOC_NAME, HO_CODE) VALUES ('SDO1', 'DR HOUSE', '01'), ('SDO2', 'DR WHO', '01')")
     End Sub
 
     Private Shared Sub AddSurgery(ByVal slno As Integer, ByVal status As String, ByVal ptNo As String,
