@@ -30,6 +30,13 @@ CREATE TABLE PATIENT (
   PTC_PHOTO VARCHAR2(100)
 );
 
+-- The age of each patient today in years, months and days (0 when no birth date is held).
+CREATE VIEW PATIENT_AGE AS SELECT PT_NO,
+  NVL(TIMESTAMPDIFF(YEAR, PTD_DOB, CURDATE()), 0) AS YEARAGE,
+  NVL(MOD(TIMESTAMPDIFF(MONTH, PTD_DOB, CURDATE()), 12), 0) AS MONTHAGE,
+  NVL(DATEDIFF(CURDATE(), ADD_MONTHS(PTD_DOB, TIMESTAMPDIFF(MONTH, PTD_DOB, CURDATE()))), 0) AS DAYAGE
+FROM PATIENT;
+
 -- Masters that the look-ups and the request lists share. The payer id goes on claims; SC_CODE is
 -- the scheme of a TPA or a policy; INC_TYPE is the kind of an insurance company (H = the hospital's
 -- own insurance; NULL = an ordinary insurer); INC_VALIDNREQ whether its cards need online

@@ -135,8 +135,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' page splits requested (R) from processed (C) and acknowledged (A) bills itself.
         ''' </summary>
         Public Function GetBillDetailsIndmode(ByVal dFrom As Date, ByVal dTo As Date, ByVal sPtNo As String, ByVal sPtName As String, ByVal sBillNo As String, ByVal sBillType As String, ByVal sType As String, ByVal sFlag As String, ByVal sDoctor As String, ByVal sFlag2 As String) As DataTable
-            Dim sPatient As String = If(sPtNo, "").Trim
-            If sPatient.ToUpper = "ALL" Then sPatient = ""
+            Dim sPatient As String = FilterValue(sPtNo)
             Dim sBlType As String = If(sBillType, "").Trim
             If sBlType.ToUpper = "SEL" Then sBlType = ""
             Return objDb.GetDataTable(

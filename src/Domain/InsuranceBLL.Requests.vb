@@ -26,8 +26,8 @@ Namespace Cylaza.Mediware.CAS.Domain
             End If
             Dim dicFilters As New Dictionary(Of String, String) From {{"TP_CODE", sTpa}, {"IN_CODE", sInsurance}, {"DO_CODE", sDoctor}, {"PT_NO", sPtNo}}
             For Each kvFilter As KeyValuePair(Of String, String) In dicFilters
-                Dim sValue As String = If(kvFilter.Value, "").Trim
-                If sValue <> "" AndAlso Not sValue.Equals("ALL", StringComparison.OrdinalIgnoreCase) Then
+                Dim sValue As String = FilterValue(kvFilter.Value)
+                If sValue <> "" Then
                     sWhere &= " AND R." & kvFilter.Key & " = @" & kvFilter.Key
                     lstParams.Add(New MySqlParameter("@" & kvFilter.Key, sValue))
                 End If
@@ -35,9 +35,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return objDb.GetDataTable(
                 "SELECT R.INC_SLNO, R.INS_POLICYNO, R.PT_NO AS PatientNo, P.PTC_PTNAME, P.PTC_PTNAME AS PatientName," &
                 " P.PTC_TITLE AS SalDesc, P.PTC_PHOTO AS PATIENTPHOTO, NVL(P.PTC_SEX, 'O') AS Sex," &
-                " TIMESTAMPDIFF(YEAR, P.PTD_DOB, CURDATE()) AS YearAge," &
-                " MOD(TIMESTAMPDIFF(MONTH, P.PTD_DOB, CURDATE()), 12) AS MonthAge," &
-                " DATEDIFF(CURDATE(), ADD_MONTHS(P.PTD_DOB, TIMESTAMPDIFF(MONTH, P.PTD_DOB, CURDATE()))) AS DayAge," &
+                " AG.YEARAGE AS YearAge, AG.MONTHAGE AS MonthAge, AG.DAYAGE AS DayAge," &
                 " R.INS_VIPTYPE AS PType, R.INS_IPOP AS IPOP, T.TPC_NAME AS TPA_NAME, I.INC_DESC, D.DOC_NAME," &
                 " TO_CHAR(" & sDateColumn & ", 'DD-MON-YYYY') AS INS_DATE, TO_CHAR(R.INS_SENDDATE, 'DD-MON-YYYY') AS INS_SENDDATE," &
                 " R.INS_PRIORITY, R.INC_CLOSE, R.IQC_QUERYASKTO, R.INN_RESUBCOUNT, R.INS_CLAIMFORM AS sfilepath," &
@@ -45,7 +43,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " NVL(L.APPROVED, 0) AS APPROVED, NVL(L.REJECTED, 0) AS REJECTED, NVL(L.PENDING, 0) AS PENDING," &
                 " NVL(L.NOTREQUIRED, 0) AS NOTREQUIRED, NVL(L.TOTAL, 0) AS TOTAL" &
                 " FROM INS_PROCEDURE_REQUEST R" &
-                " LEFT JOIN PATIENT P ON P.PT_NO = R.PT_NO" &
+                " LEFT JOIN PATIENT P ON P.PT_NO = R.PT_NO LEFT JOIN PATIENT_AGE AG ON AG.PT_NO = R.PT_NO" &
                 " LEFT JOIN TPA T ON T.TP_CODE = R.TP_CODE" &
                 " LEFT JOIN INSURANCE_COMPANY I ON I.IN_CODE = R.IN_CODE" &
                 " LEFT JOIN DOCTOR D ON D.DO_CODE = R.DO_CODE" &

@@ -5,26 +5,6 @@ Namespace Cylaza.Mediware.CAS.Domain
     Partial Public Class InsuranceBLL
 
         ''' <summary>
-        ''' The patient's age in years, months and days up to today (0 when no birth date is held),
-        ''' for a query that joins PATIENT as P.
-        ''' </summary>
-        Private Const SurgeryPreReqAgeColumns As String =
-            " NVL(TIMESTAMPDIFF(YEAR, P.PTD_DOB, CURDATE()), 0) AS YearAge," &
-            " NVL(MOD(TIMESTAMPDIFF(MONTH, P.PTD_DOB, CURDATE()), 12), 0) AS MonthAge," &
-            " NVL(DATEDIFF(CURDATE(), ADD_MONTHS(P.PTD_DOB, TIMESTAMPDIFF(MONTH, P.PTD_DOB, CURDATE()))), 0) AS DayAge"
-
-        ''' <summary>
-        ''' A filter value as the queries compare it: Nothing, "" and "ALL" (any case) give "",
-        ''' which means no filter.
-        ''' </summary>
-        Private Shared Function SurgeryPreReqFilter(ByVal sValue As String) As String
-            If sValue Is Nothing Then Return ""
-            sValue = sValue.Trim
-            If sValue.Equals("ALL", StringComparison.OrdinalIgnoreCase) Then Return ""
-            Return sValue
-        End Function
-
-        ''' <summary>
         ''' Surgery requests booked in the date range. A status with a leading "P" asks for the
         ''' pending list (P, I, E); any other status for the requests sent on (S, A, R, Q, D, W).
         ''' TPA, insurance, doctor and patient filter by code unless "" or "ALL". The request type
@@ -34,11 +14,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim sStatuses As String = If(If(sStatus, "").StartsWith("P"), "PIE", "SARQDW")
             Return objDb.GetDataTable(
                 "SELECT S.INS_STATUS, P.PT_NO AS PatientNo, P.PTC_PHOTO AS PATIENTPHOTO, P.PTC_TITLE AS SalDesc," &
-                " P.PTC_PTNAME AS PatientName, S.PTYPE AS PType," & SurgeryPreReqAgeColumns & ", NVL(P.PTC_SEX, 'O') AS Sex," &
+                " P.PTC_PTNAME AS PatientName, S.PTYPE AS PType, NVL(P.PTC_SEX, 'O') AS Sex," &
+                " AG.YEARAGE AS YearAge, AG.MONTHAGE AS MonthAge, AG.DAYAGE AS DayAge," &
                 " S.SRC_DESC, T.TPC_NAME AS TPA_NAME, I.INC_DESC, D.DOC_NAME, S.NSC_DESC," &
                 " TO_CHAR(S.TBD_DATE, 'DD-MON-YYYY') AS TBD_DATE, TO_CHAR(S.BKD_DATE, 'DD-MON-YYYY') AS BKD_DATE," &
                 " S.REQTYPE AS reqtype, S.TB_SLNO, S.IQC_QUERYASKTO, S.SFILEPATH AS sfilepath, S.APPRFILEPATH AS apprfilepath" &
-                " FROM INS_SURGERYREQ S JOIN PATIENT P ON P.PT_NO = S.PT_NO" &
+                " FROM INS_SURGERYREQ S JOIN PATIENT P ON P.PT_NO = S.PT_NO JOIN PATIENT_AGE AG ON AG.PT_NO = S.PT_NO" &
                 " LEFT JOIN TPA T ON T.TP_CODE = S.TP_CODE" &
                 " LEFT JOIN INSURANCE_COMPANY I ON I.IN_CODE = S.IN_CODE" &
                 " LEFT JOIN DOCTOR D ON D.DO_CODE = S.DO_CODE" &
@@ -48,8 +29,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " ORDER BY S.BKD_DATE, S.TB_SLNO",
                 New MySqlParameter("@STATUSES", sStatuses),
                 New MySqlParameter("@FDATE", dFrom.Date), New MySqlParameter("@TDATE", dTo.Date),
-                New MySqlParameter("@TPA", SurgeryPreReqFilter(sTpa)), New MySqlParameter("@INS", SurgeryPreReqFilter(sInsurance)),
-                New MySqlParameter("@DOC", SurgeryPreReqFilter(sDoctor)), New MySqlParameter("@PTNO", SurgeryPreReqFilter(sPtNo)))
+                New MySqlParameter("@TPA", FilterValue(sTpa)), New MySqlParameter("@INS", FilterValue(sInsurance)),
+                New MySqlParameter("@DOC", FilterValue(sDoctor)), New MySqlParameter("@PTNO", FilterValue(sPtNo)))
         End Function
 
         ''' <summary>
@@ -61,11 +42,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim sStatuses As String = If(If(sStatus, "").StartsWith("P"), "NIE", "SARQDW")
             Return objDb.GetDataTable(
                 "SELECT P.PT_NO AS PatientNo, P.PTC_PHOTO AS PATIENTPHOTO, P.PTC_TITLE AS SalDesc, P.PTC_PTNAME AS PatientName," &
-                " A.IPA_PTYPE AS PType, CASE WHEN A.IPA_EXREQDATE IS NULL THEN 'N' ELSE 'E' END AS ExtendStatus," & SurgeryPreReqAgeColumns & "," &
+                " A.IPA_PTYPE AS PType, CASE WHEN A.IPA_EXREQDATE IS NULL THEN 'N' ELSE 'E' END AS ExtendStatus," &
+                " AG.YEARAGE AS YearAge, AG.MONTHAGE AS MonthAge, AG.DAYAGE AS DayAge," &
                 " T.TPC_NAME AS TpaName, I.INC_DESC AS InsDesc, NVL(PO.POC_NAME, '') AS PolicyName, NVL(A.IPA_POLICYNO, '') AS PolicyNo," &
                 " D.DOC_NAME AS DoctorName, A.IPA_BEDNO AS BedNo, A.IPA_REQAMT AS PreReqAmnt, A.IPA_APPRAMT AS ApprAmnt," &
                 " A.IPA_SLNO AS PreReqSlNo, A.IPA_STATUS AS PreReqStatus, A.IPA_QUERYASKTO AS IQC_QUERYASKTO" &
-                " FROM INS_PREAPPROVAL A JOIN PATIENT P ON P.PT_NO = A.PT_NO" &
+                " FROM INS_PREAPPROVAL A JOIN PATIENT P ON P.PT_NO = A.PT_NO JOIN PATIENT_AGE AG ON AG.PT_NO = A.PT_NO" &
                 " LEFT JOIN TPA T ON T.TP_CODE = A.TP_CODE" &
                 " LEFT JOIN INSURANCE_COMPANY I ON I.IN_CODE = A.IN_CODE" &
                 " LEFT JOIN POLICY PO ON PO.PO_CODE = A.PO_CODE" &
@@ -75,7 +57,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " ORDER BY A.IPA_REQDATE, A.IPA_SLNO",
                 New MySqlParameter("@STATUSES", sStatuses),
                 New MySqlParameter("@FDATE", dFrom.Date), New MySqlParameter("@TDATE", dTo.Date),
-                New MySqlParameter("@PTNO", SurgeryPreReqFilter(sPtNo)))
+                New MySqlParameter("@PTNO", FilterValue(sPtNo)))
         End Function
 
         ''' <summary>
@@ -103,8 +85,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " AND (@INS = '' OR A.IN_CODE = @INS) AND (@TPA = '' OR A.TP_CODE = @TPA) AND (@PTNO = '' OR A.PT_NO = @PTNO)" &
                 " ORDER BY A.IPA_REQDATE, A.IPA_SLNO",
                 New MySqlParameter("@FDATE", dFrom.Date), New MySqlParameter("@TDATE", dTo.Date),
-                New MySqlParameter("@STATUS", SurgeryPreReqFilter(sStatus)), New MySqlParameter("@INS", SurgeryPreReqFilter(sInsurance)),
-                New MySqlParameter("@TPA", SurgeryPreReqFilter(sTpa)), New MySqlParameter("@PTNO", SurgeryPreReqFilter(sPtNo)))
+                New MySqlParameter("@STATUS", FilterValue(sStatus)), New MySqlParameter("@INS", FilterValue(sInsurance)),
+                New MySqlParameter("@TPA", FilterValue(sTpa)), New MySqlParameter("@PTNO", FilterValue(sPtNo)))
         End Function
 
     End Class

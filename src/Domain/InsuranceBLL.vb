@@ -30,6 +30,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return objDb.GetDataTable("SELECT INC_PERIODRANGE FROM HOSPITAL")
         End Function
 
+        ''' <summary>
+        ''' A code filter as the queries compare it: Nothing, "" and "ALL" (any case) give "",
+        ''' which means no filter.
+        ''' </summary>
+        Private Shared Function FilterValue(ByVal sValue As String) As String
+            If sValue Is Nothing Then Return ""
+            sValue = sValue.Trim
+            If sValue.Equals("ALL", StringComparison.OrdinalIgnoreCase) Then Return ""
+            Return sValue
+        End Function
+
     End Class
 
 End Namespace

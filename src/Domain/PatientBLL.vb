@@ -5,16 +5,14 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class PatientBLL
 
         ''' <summary>
-        ''' One row for the patient, with the age in years, months and days up to today (0 when no
-        ''' birth date is held). The other parameters are accepted as the callers pass them.
+        ''' One row for the patient, with the age in years, months and days up to today. The other
+        ''' parameters are accepted as the callers pass them.
         ''' </summary>
         Public Function GetPatientById(ByVal sPatientNo As String, ByVal sVisitNo As String, ByVal sIpNo As String, ByVal sOpNo As String, ByVal sMode As String) As DataTable
             Return New ClassDbFunctions().GetDataTable(
-                "SELECT PT_NO, PTC_TITLE, PTC_PTNAME, PTC_SEX, PTD_DOB, PTC_MOBILE, PTC_PHOTO AS PatientPhoto," &
-                " NVL(TIMESTAMPDIFF(YEAR, PTD_DOB, CURDATE()), 0) AS PTN_YEARAGE," &
-                " NVL(MOD(TIMESTAMPDIFF(MONTH, PTD_DOB, CURDATE()), 12), 0) AS PTN_MONTHAGE," &
-                " NVL(DATEDIFF(CURDATE(), ADD_MONTHS(PTD_DOB, TIMESTAMPDIFF(MONTH, PTD_DOB, CURDATE()))), 0) AS PTN_DAYAGE" &
-                " FROM PATIENT WHERE PT_NO = @PTNO",
+                "SELECT P.PT_NO, PTC_TITLE, PTC_PTNAME, PTC_SEX, PTD_DOB, PTC_MOBILE, PTC_PHOTO AS PatientPhoto," &
+                " AG.YEARAGE AS PTN_YEARAGE, AG.MONTHAGE AS PTN_MONTHAGE, AG.DAYAGE AS PTN_DAYAGE" &
+                " FROM PATIENT P JOIN PATIENT_AGE AG ON AG.PT_NO = P.PT_NO WHERE P.PT_NO = @PTNO",
                 New MySqlParameter("@PTNO", sPatientNo))
         End Function
 
