@@ -108,9 +108,9 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetBedDetails(ByVal sWord As String, Optional ByVal sPtNo As String = "") As DataTable
             Return objDb.GetDataTable(
                 "SELECT BDC_NO, BD_CODE FROM BED WHERE UPPER(BDC_NO) LIKE '%' || UPPER(@WORD) || '%'" &
-                " AND (@PTNO IN ('', 'ALL') OR PT_NO = @PTNO) ORDER BY BDC_NO",
+                " AND (@PTNO = '' OR PT_NO = @PTNO) ORDER BY BDC_NO",
                 New MySqlParameter("@WORD", If(sWord, "")),
-                New MySqlParameter("@PTNO", If(sPtNo, "")))
+                New MySqlParameter("@PTNO", FilterValue(sPtNo)))
         End Function
 
         ''' <summary>
@@ -124,13 +124,13 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " FROM PATIENT_DIAGNOSIS G LEFT JOIN DOCTOR D ON D.DO_CODE = G.DO_CODE" &
                 " WHERE (CASE WHEN @PATTYPE = 'IP' THEN G.IP_NO ELSE G.VSC_SLNO END) = (CASE WHEN @PATTYPE = 'IP' THEN @IPNO ELSE @VISIT END)" &
                 " AND (@DOCODE = '' OR G.DO_CODE = @DOCODE)" &
-                " AND (@PTNO IN ('', 'ALL') OR G.PT_NO = @PTNO)" &
+                " AND (@PTNO = '' OR G.PT_NO = @PTNO)" &
                 " ORDER BY G.PD_SLNO",
                 New MySqlParameter("@PATTYPE", If(sPatType, "")),
                 New MySqlParameter("@IPNO", If(sIpNo, "")),
                 New MySqlParameter("@VISIT", If(sVisitSlno, "")),
                 New MySqlParameter("@DOCODE", If(sDoCode, "")),
-                New MySqlParameter("@PTNO", If(sPtNo, "")))
+                New MySqlParameter("@PTNO", FilterValue(sPtNo)))
         End Function
 
         ''' <summary>
@@ -155,8 +155,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " NVL(P.POC_NAME, '') AS POLICYNAME, NVL(N.INS_POLICYNO, '') AS INS_POLICYNO, TO_CHAR(N.IND_PTO, 'DD/MM/YYYY') AS IND_PTO" &
                 " FROM PATIENT_INSURANCE N LEFT JOIN TPA T ON T.TP_CODE = N.TP_CODE" &
                 " LEFT JOIN INSURANCE_COMPANY I ON I.IN_CODE = N.IN_CODE LEFT JOIN POLICY P ON P.PO_CODE = N.PO_CODE" &
-                " WHERE @PTNO IN ('', 'ALL') OR N.PT_NO = @PTNO ORDER BY N.INS_SLNO",
-                New MySqlParameter("@PTNO", If(sPtNo, "")))
+                " WHERE @PTNO = '' OR N.PT_NO = @PTNO ORDER BY N.INS_SLNO",
+                New MySqlParameter("@PTNO", FilterValue(sPtNo)))
         End Function
 
         ''' <summary>
