@@ -27,7 +27,7 @@ start() {
 
   mariadb-install-db --no-defaults --datadir="$RUN/db" --user=root >"$RUN/mariadb-install.log" 2>&1
   mariadbd --no-defaults --datadir="$RUN/db" --user=root --bind-address=127.0.0.1 --port=$DB_PORT \
-    --socket="$RUN/mariadb.sock" --pid-file="$RUN/mariadb.pid" --skip-name-resolve --sql-mode=ORACLE \
+    --socket="$RUN/mariadb.sock" --pid-file="$RUN/mariadb.pid" --skip-name-resolve --sql-mode=ORACLE,NO_BACKSLASH_ESCAPES \
     --log-error="$RUN/mariadb.log" &
   for _ in $(seq 60); do [ -S "$RUN/mariadb.sock" ] && break; sleep 0.5; done
   mariadb --no-defaults -S "$RUN/mariadb.sock" -u root \

@@ -1,5 +1,5 @@
--- Schema of the insurance module, for MariaDB started with --sql-mode=ORACLE (stand-in for the
--- Oracle server). run.sh loads it into an empty database.
+-- Schema of the insurance module, for MariaDB started with --sql-mode=ORACLE,NO_BACKSLASH_ESCAPES
+-- (stand-in for the Oracle server). run.sh loads it into an empty database.
 
 -- Hospital settings: one row.
 CREATE TABLE HOSPITAL (

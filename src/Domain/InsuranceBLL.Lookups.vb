@@ -102,15 +102,24 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         ''' <summary>
-        ''' The beds whose number holds the raw word; with a patient number, only the bed that
-        ''' patient is in.
+        ''' The beds whose number holds the raw word.
         ''' </summary>
-        Public Function GetBedDetails(ByVal sWord As String, Optional ByVal sPtNo As String = "") As DataTable
+        Public Function GetBedDetails(ByVal sWord As String) As DataTable
+            Return objDb.GetDataTable(
+                "SELECT BDC_NO, BD_CODE FROM BED WHERE UPPER(BDC_NO) LIKE '%' || UPPER(@WORD) || '%' ORDER BY BDC_NO",
+                New MySqlParameter("@WORD", If(sWord, "")))
+        End Function
+
+        ''' <summary>
+        ''' The beds whose number holds the raw word that the given patient is in; none when the
+        ''' patient number is empty or missing.
+        ''' </summary>
+        Public Function GetBedDetails(ByVal sWord As String, ByVal sPtNo As String) As DataTable
             Return objDb.GetDataTable(
                 "SELECT BDC_NO, BD_CODE FROM BED WHERE UPPER(BDC_NO) LIKE '%' || UPPER(@WORD) || '%'" &
-                " AND (@PTNO = '' OR PT_NO = @PTNO) ORDER BY BDC_NO",
+                " AND PT_NO = @PTNO ORDER BY BDC_NO",
                 New MySqlParameter("@WORD", If(sWord, "")),
-                New MySqlParameter("@PTNO", FilterValue(sPtNo)))
+                New MySqlParameter("@PTNO", If(sPtNo, "").Trim))
         End Function
 
         ''' <summary>
@@ -144,9 +153,9 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
 
         ''' <summary>
-        ''' The insurances that the patient holds. INS_SLNO comes back as text and the company,
-        ''' policy and card number never null (the page compares and converts them unguarded);
-        ''' IND_PTO, the end of cover, as dd/MM/yyyy text. The second parameter is accepted as the
+        ''' The insurances that the given patient holds, none without a patient number. INS_SLNO
+        ''' comes back as text and the company, policy and card number never null (the page compares
+        ''' and converts them unguarded); IND_PTO, the end of cover, as dd/MM/yyyy text. The second parameter is accepted as the
         ''' caller passes it ("").
         ''' </summary>
         Public Function LoadInsuranceDetails(ByVal sPtNo As String, ByVal sInsSlno As String) As DataTable
@@ -155,8 +164,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 " NVL(P.POC_NAME, '') AS POLICYNAME, NVL(N.INS_POLICYNO, '') AS INS_POLICYNO, TO_CHAR(N.IND_PTO, 'DD/MM/YYYY') AS IND_PTO" &
                 " FROM PATIENT_INSURANCE N LEFT JOIN TPA T ON T.TP_CODE = N.TP_CODE" &
                 " LEFT JOIN INSURANCE_COMPANY I ON I.IN_CODE = N.IN_CODE LEFT JOIN POLICY P ON P.PO_CODE = N.PO_CODE" &
-                " WHERE @PTNO = '' OR N.PT_NO = @PTNO ORDER BY N.INS_SLNO",
-                New MySqlParameter("@PTNO", FilterValue(sPtNo)))
+                " WHERE N.PT_NO = @PTNO ORDER BY N.INS_SLNO",
+                New MySqlParameter("@PTNO", If(sPtNo, "").Trim))
         End Function
 
         ''' <summary>

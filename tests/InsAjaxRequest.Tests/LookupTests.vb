@@ -282,6 +282,9 @@ Public Class LookupTests
                      "<li><a href='javascript:void(0)' onclick=""javascript:InsertBed('W1-102','LKB2');"">W1-102</a></li>" & vbLf &
                      "</Ul>" & vbLf, html)
         Assert.Equal("", GetPage("ReqType=INS_GetRespectiveBedNo&patientNo=0000077703"))
+        ' No patient: no bed, not every bed.
+        Assert.Equal("", GetPage("ReqType=INS_GetRespectiveBedNo&patientNo="))
+        Assert.Equal("", GetPage("ReqType=INS_GetRespectiveBedNo"))
     End Sub
 
     ' ---- Diagnoses ----
@@ -323,6 +326,9 @@ Public Class LookupTests
         Assert.DoesNotContain("Zorvex Life", html)
         Assert.Contains("Zorvex Health", html)
         Assert.Equal("<div style='margin-top:35px' class=''>Insurance Details Not Found.</div>", GetPage("ReqType=Ins_PatInsurances&sWord=&Pt_no=0000077703&Ins_Slno="))
+        ' No patient: no insurances, not those of every patient.
+        Assert.Equal("<div style='margin-top:35px' class=''>Insurance Details Not Found.</div>", GetPage("ReqType=Ins_PatInsurances&sWord=&Pt_no=&Ins_Slno="))
+        Assert.Equal("<div style='margin-top:35px' class=''>Insurance Details Not Found.</div>", GetPage("ReqType=Ins_PatInsurances&sWord=&Ins_Slno="))
     End Sub
 
     <Fact>
