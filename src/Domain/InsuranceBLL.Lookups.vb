@@ -155,8 +155,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>
         ''' The insurances that the given patient holds, none without a patient number. INS_SLNO
         ''' comes back as text and the company, policy and card number never null (the page compares
-        ''' and converts them unguarded); IND_PTO, the end of cover, as dd/MM/yyyy text. The second parameter is accepted as the
-        ''' caller passes it ("").
+        ''' and converts them unguarded); IND_PTO, the end of cover, as dd/MM/yyyy text. The second
+        ''' parameter is accepted as the caller passes it ("").
         ''' </summary>
         Public Function LoadInsuranceDetails(ByVal sPtNo As String, ByVal sInsSlno As String) As DataTable
             Return objDb.GetDataTable(
