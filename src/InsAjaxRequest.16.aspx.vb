@@ -33,9 +33,9 @@ Partial Public Class InsAjaxRequest
 
             ' An empty table writes nothing at all, with no "not found" entry.
             For Each dr As DataRow In dt.Rows
-                ' The dot is escaped so it matches only a literal dot when highlighting, not any
-                ' character.
-                strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertCatCode('" & JsArg(dr("Code")) & "','" & JsArg(dr("Description")) & "');" & Chr(34) & ">" & HighlightMatch(dr("Code").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                ' The word is escaped so it matches literally when highlighting: a dot, bracket or
+                ' plus sign stands for itself.
+                strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertCatCode('" & JsArg(dr("Code")) & "','" & JsArg(dr("Description")) & "');" & Chr(34) & ">" & HighlightMatch(dr("Code").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
 
             If dt.Rows.Count > 0 Then
@@ -61,20 +61,18 @@ Partial Public Class InsAjaxRequest
             If dt.Rows.Count > 0 Then
                 strHtml.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows
-                    ' Escaping the quote as \' still matches a literal quote in .NET regex syntax.
-                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:FillRelation('" & JsArg(dr("REC_DESC")) & "','" & JsArg(dr("RE_CODE")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("REC_DESC").ToString(), sword.Replace(".", "\.").Replace("'", "\'"), sword) & "</a></li>")
+                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:FillRelation('" & JsArg(dr("REC_DESC")) & "','" & JsArg(dr("RE_CODE")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("REC_DESC").ToString(), Regex.Escape(sword), sword) & "</a></li>")
                 Next
                 strHtml.AppendLine("</Ul>")
             Else
                 strHtml.AppendLine("<Ul>")
-                strHtml.AppendLine("<li><a><span style='color:red'>No Items Found </span></a><li>")
+                strHtml.AppendLine("<li><a><span style='color:red'>No Items Found </span></a></li>")
                 strHtml.AppendLine("</Ul>")
             End If
             Response.Write(strHtml.ToString())
         Catch ex As Exception
-            ' The exception text is written in place of the list, so the suggestion box shows it
-            ' to the user.
-            Response.Write(ex.Message)
+            Dim objGenFun As New GenFunction
+            objGenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
     Private Sub GetSpeciality(ByVal sword As String)
@@ -86,17 +84,18 @@ Partial Public Class InsAjaxRequest
             If dt.Rows.Count > 0 Then
                 strHtml.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows
-                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertSpeciality('" & JsArg(dr("Descr")) & "','" & JsArg(dr("code")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("Descr").ToString(), sword.Replace(".", "\.").Replace("'", "\'"), sword) & "</a></li>")
+                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertSpeciality('" & JsArg(dr("Descr")) & "','" & JsArg(dr("code")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("Descr").ToString(), Regex.Escape(sword), sword) & "</a></li>")
                 Next
                 strHtml.AppendLine("</Ul>")
             Else
                 strHtml.AppendLine("<Ul>")
-                strHtml.AppendLine("<li><a><span style='color:red'>No Items Found </span></a><li>")
+                strHtml.AppendLine("<li><a><span style='color:red'>No Items Found </span></a></li>")
                 strHtml.AppendLine("</Ul>")
             End If
             Response.Write(strHtml.ToString())
         Catch ex As Exception
-            Response.Write(ex.Message)
+            Dim objGenFun As New GenFunction
+            objGenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
@@ -123,17 +122,17 @@ Partial Public Class InsAjaxRequest
                     End If
                     ' The name is HTML-encoded here because it is output directly, outside
                     ' HighlightMatch.
-                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:FillPatient('" & JsArg(dr("PTC_PTNAME")) & "','" & JsArg(dr("PT_NO")) & "','" & JsArg(dr("PTC_SEX")) & "','" & JsArg(strDOB) & "');" & Chr(34) & ">" & HighlightMatch(dr("PT_NO").ToString(), sword.Replace(".", "\.").Replace("'", "\'"), sword) & "<i style=" & Chr(34) & "padding-left:10px;" & Chr(34) & "> " & HttpUtility.HtmlEncode(dr("PTC_PTNAME").ToString()) & "</i></a></li>")
+                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:FillPatient('" & JsArg(dr("PTC_PTNAME")) & "','" & JsArg(dr("PT_NO")) & "','" & JsArg(dr("PTC_SEX")) & "','" & JsArg(strDOB) & "');" & Chr(34) & ">" & HighlightMatch(dr("PT_NO").ToString(), Regex.Escape(sword), sword) & "<i style=" & Chr(34) & "padding-left:10px;" & Chr(34) & "> " & HttpUtility.HtmlEncode(dr("PTC_PTNAME").ToString()) & "</i></a></li>")
                 Next
                 strHtml.AppendLine("</Ul>")
             Else
                 strHtml.AppendLine("<Ul>")
-                strHtml.AppendLine("<li><a><span style='color:red'>No Items Found </span></a><li>")
+                strHtml.AppendLine("<li><a><span style='color:red'>No Items Found </span></a></li>")
                 strHtml.AppendLine("</Ul>")
             End If
             Response.Write(strHtml.ToString())
         Catch ex As Exception
-            Response.Write(ex.Message)
+            objGenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
@@ -189,17 +188,18 @@ Partial Public Class InsAjaxRequest
 
                 strHtml.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows
-                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertAuthority('" & JsArg(dr("DAC_DESC")) & "','" & JsArg(dr("DA_CODE")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("DAC_DESC").ToString(), sFilterConditions.Replace(".", "\.").Replace("'", "\'"), sFilterConditions) & "</a></li>")
+                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertAuthority('" & JsArg(dr("DAC_DESC")) & "','" & JsArg(dr("DA_CODE")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("DAC_DESC").ToString(), Regex.Escape(sFilterConditions), sFilterConditions) & "</a></li>")
                 Next
                 strHtml.AppendLine("</Ul>")
             Else
                 strHtml.AppendLine("<Ul>")
-                strHtml.AppendLine("<li><a><span style='color:red'>No list Found </span></a><li>")
+                strHtml.AppendLine("<li><a><span style='color:red'>No list Found </span></a></li>")
                 strHtml.AppendLine("</Ul>")
             End If
             Response.Write(strHtml.ToString())
         Catch ex As Exception
-            Response.Write(ex.Message)
+            Dim objGenFun As New GenFunction
+            objGenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
@@ -213,17 +213,18 @@ Partial Public Class InsAjaxRequest
 
                 strHtml.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows
-                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertCategory('" & JsArg(dr("DCC_DESC")) & "','" & JsArg(dr("DC_CODE")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("DCC_DESC").ToString(), sFilterConditions.Replace(".", "\.").Replace("'", "\'"), sFilterConditions) & "</a></li>")
+                    strHtml.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertCategory('" & JsArg(dr("DCC_DESC")) & "','" & JsArg(dr("DC_CODE")) & "'  );" & Chr(34) & ">" & HighlightMatch(dr("DCC_DESC").ToString(), Regex.Escape(sFilterConditions), sFilterConditions) & "</a></li>")
                 Next
                 strHtml.AppendLine("</Ul>")
             Else
                 strHtml.AppendLine("<Ul>")
-                strHtml.AppendLine("<li><a><span style='color:red'>No list Found </span></a><li>")
+                strHtml.AppendLine("<li><a><span style='color:red'>No list Found </span></a></li>")
                 strHtml.AppendLine("</Ul>")
             End If
             Response.Write(strHtml.ToString())
         Catch ex As Exception
-            Response.Write(ex.Message)
+            Dim objGenFun As New GenFunction
+            objGenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

@@ -224,11 +224,11 @@ Partial Public Class InsAjaxRequest
                         Else
                             TpaName = " "
                         End If
-                        strOutput = strOutput + "<td>" & TpaName & "</td>"
-                        strOutput = strOutput + "<td id='inscompany'>" & IIf(IsDBNull(dtInsDet.Rows(i)("INSCOMPANY")), "", StrConv(dtInsDet.Rows(i)("INSCOMPANY"), VbStrConv.ProperCase)) & " <input type='hidden' id='_hidInslNo' value='" & dtInsDet.Rows(i)("INS_SLNO") & "'/> </td>"
-                        strOutput = strOutput + ("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;'>" & IIf(IsDBNull(dtInsDet.Rows(i)("POLICYNAME")), "", StrConv(dtInsDet.Rows(i)("POLICYNAME"), VbStrConv.ProperCase)) & "</td>")
-                        strOutput = strOutput + ("<td>" & IIf(IsDBNull(dtInsDet.Rows(i)("INS_POLICYNO")), "", StrConv(dtInsDet.Rows(i)("INS_POLICYNO"), VbStrConv.ProperCase)) & "</td>")
-                        strOutput = strOutput + ("<td>" & (dtInsDet.Rows(i)("IND_PTO")) & "</td>")
+                        strOutput = strOutput + "<td>" & HtmlText(TpaName) & "</td>"
+                        strOutput = strOutput + "<td id='inscompany'>" & HtmlText(If(IsDBNull(dtInsDet.Rows(i)("INSCOMPANY")), "", StrConv(dtInsDet.Rows(i)("INSCOMPANY"), VbStrConv.ProperCase))) & " <input type='hidden' id='_hidInslNo' value='" & HtmlText(dtInsDet.Rows(i)("INS_SLNO")) & "'/> </td>"
+                        strOutput = strOutput + ("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;'>" & HtmlText(If(IsDBNull(dtInsDet.Rows(i)("POLICYNAME")), "", StrConv(dtInsDet.Rows(i)("POLICYNAME"), VbStrConv.ProperCase))) & "</td>")
+                        strOutput = strOutput + ("<td>" & HtmlText(If(IsDBNull(dtInsDet.Rows(i)("INS_POLICYNO")), "", StrConv(dtInsDet.Rows(i)("INS_POLICYNO"), VbStrConv.ProperCase))) & "</td>")
+                        strOutput = strOutput + ("<td>" & HtmlText(dtInsDet.Rows(i)("IND_PTO")) & "</td>")
                         strOutput = strOutput + "</tr>"
                     End If
                 Next
@@ -255,9 +255,9 @@ Partial Public Class InsAjaxRequest
             End If
             For Each tpa As DataRow In dt1.Rows
                 If Topup = "N" Then
-                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPAName('" & tpa("TPACode") & "','" & tpa("TPAName") & "','" & tpa("SCHEME") & "','" & tpa("TPASchemeCode") & "');" & """" & ">" & HighlightWord(tpa("TPAName").ToString, sWord) & "</a></li>")
+                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPAName('" & JsArg(tpa("TPACode")) & "','" & JsArg(tpa("TPAName")) & "','" & JsArg(tpa("SCHEME")) & "','" & JsArg(tpa("TPASchemeCode")) & "');" & """" & ">" & HighlightWord(tpa("TPAName").ToString, sWord) & "</a></li>")
                 ElseIf Topup = "Y" Then
-                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPANametop('" & tpa("TPACode") & "','" & tpa("TPAName") & "','" & tpa("SCHEME") & "','" & tpa("TPASchemeCode") & "');" & """" & ">" & HighlightWord(tpa("TPAName").ToString, sWord) & "</a></li>")
+                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPANametop('" & JsArg(tpa("TPACode")) & "','" & JsArg(tpa("TPAName")) & "','" & JsArg(tpa("SCHEME")) & "','" & JsArg(tpa("TPASchemeCode")) & "');" & """" & ">" & HighlightWord(tpa("TPAName").ToString, sWord) & "</a></li>")
                 End If
             Next
             If dt1.Rows.Count > 0 Then

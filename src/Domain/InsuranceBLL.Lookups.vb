@@ -154,14 +154,13 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>
         ''' The insurances that the given patient holds, none without a patient number. INS_SLNO
-        ''' comes back as text and the company, policy and card number never null (the page compares
-        ''' and converts them unguarded); IND_PTO, the end of cover, as dd/MM/yyyy text. The second
-        ''' parameter is accepted as the caller passes it ("").
+        ''' comes back as text (the page compares it with a string); IND_PTO, the end of cover, as
+        ''' dd/MM/yyyy text. The second parameter is accepted as the caller passes it ("").
         ''' </summary>
         Public Function LoadInsuranceDetails(ByVal sPtNo As String, ByVal sInsSlno As String) As DataTable
             Return objDb.GetDataTable(
-                "SELECT CAST(N.INS_SLNO AS VARCHAR(10)) AS INS_SLNO, T.TPC_NAME AS TPANAME, NVL(I.INC_DESC, '') AS INSCOMPANY," &
-                " NVL(P.POC_NAME, '') AS POLICYNAME, NVL(N.INS_POLICYNO, '') AS INS_POLICYNO, TO_CHAR(N.IND_PTO, 'DD/MM/YYYY') AS IND_PTO" &
+                "SELECT CAST(N.INS_SLNO AS VARCHAR(10)) AS INS_SLNO, T.TPC_NAME AS TPANAME, I.INC_DESC AS INSCOMPANY," &
+                " P.POC_NAME AS POLICYNAME, N.INS_POLICYNO, TO_CHAR(N.IND_PTO, 'DD/MM/YYYY') AS IND_PTO" &
                 " FROM PATIENT_INSURANCE N LEFT JOIN TPA T ON T.TP_CODE = N.TP_CODE" &
                 " LEFT JOIN INSURANCE_COMPANY I ON I.IN_CODE = N.IN_CODE LEFT JOIN POLICY P ON P.PO_CODE = N.PO_CODE" &
                 " WHERE N.PT_NO = @PTNO ORDER BY N.INS_SLNO",

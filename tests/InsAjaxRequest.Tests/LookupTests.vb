@@ -213,6 +213,9 @@ Public Class LookupTests
         Assert.DoesNotContain("MNEC-004", html)
         Assert.DoesNotContain("CODE-01", html)
         Assert.Equal("", GetPage("ReqType=INS-GetCatCode&Word=nomatchqq"))
+        ' Signs in the word match literally.
+        Execute("INSERT INTO REJECTION_CODE VALUES ('MNEC+9', 'Plus code', 'D', 'S')")
+        Assert.Contains("InsertCatCode('MNEC+9','Plus code');"">MNEC" & Red & "+9</span></a>", GetPage("ReqType=INS-GetCatCode&Word=%2B9"))
     End Sub
 
     ' ---- Doctors ----
@@ -329,6 +332,9 @@ Public Class LookupTests
         ' No patient: no insurances, not those of every patient.
         Assert.Equal("<div style='margin-top:35px' class=''>Insurance Details Not Found.</div>", GetPage("ReqType=Ins_PatInsurances&sWord=&Pt_no=&Ins_Slno="))
         Assert.Equal("<div style='margin-top:35px' class=''>Insurance Details Not Found.</div>", GetPage("ReqType=Ins_PatInsurances&sWord=&Ins_Slno="))
+        ' Names are written as text.
+        Execute("UPDATE INSURANCE_COMPANY SET INC_DESC = 'Zorvex Health & Life' WHERE IN_CODE = 'LKI2'")
+        Assert.Contains("<td id='inscompany'>Zorvex Health &amp; Life <input", GetPage("ReqType=Ins_PatInsurances&sWord=&Pt_no=0000077701&Ins_Slno="))
     End Sub
 
     <Fact>
@@ -346,6 +352,8 @@ Public Class LookupTests
         Assert.Contains("FillRelation('Son','LKR1'  );", html)
         Assert.DoesNotContain("Mother", html)
         Assert.Contains("<li><a><span style='color:red'>No Items Found </span></a>", GetPage("ReqType=HOS_INS-GetRelation&Word=nomatchqq"))
+        Execute("INSERT INTO RELATION VALUES ('LKR4', 'Son (adopted)')")
+        Assert.Contains("FillRelation('Son (adopted)','LKR4'  );"">Son " & Red & "(adopted</span>)</a>", GetPage("ReqType=HOS_INS-GetRelation&Word=(adopted"))
     End Sub
 
     ' ---- Discounts ----
@@ -401,7 +409,8 @@ Public Class LookupTests
         Assert.Contains("InsertInsurance('O\u0027Zorvex Mutual','LKI6')", GetPage("ReqType=INS-GetInsurance&TpaCode=LKT3&Word=o'zorvex"))
         ' Upper-cased only (GetInsuranceName) and raw (GetTPAName).
         Assert.Contains("InsertInsuranceName('O\u0027Zorvex Trust','LKI7')", GetPage("ReqType=INS-GetInsList&Word=o'zorvex"))
-        Assert.Contains(">" & Red & "o&#39;zorvex</span> Direct</a>", GetPage("ReqType=INS_GetTPAName&sWord=o'zorvex&TopUp=N"))
+        html = GetPage("ReqType=INS_GetTPAName&sWord=o'zorvex&TopUp=N")
+        Assert.Contains("javascript:InsertTPAName('LKT4','O\u0027Zorvex Direct','','');"">" & Red & "o&#39;zorvex</span> Direct</a>", html)
     End Sub
 
 End Class
