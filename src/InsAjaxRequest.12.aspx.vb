@@ -151,15 +151,14 @@ Partial Public Class InsAjaxRequest
                         strbulder.AppendLine("<td style='width:5px'></td>")
                     End If
                     strbulder.AppendLine("<td style='width:5px'></td>")
-                    ' PolicyName has no DBNull check. CType of DBNull to String throws, and the
-                    ' Catch below then logs it and the request produces no HTML at all.
-                    strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;'>" & HtmlText(StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase)) & "</td>")
+                    ' A null PolicyName or PolicyNo converts to an empty string.
+                    strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;'>" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "</td>")
                     strbulder.AppendLine("<td style='width:4px'></td>")
                     class2 = ""
 
                     ' In this table the policy number is upper-cased. The full-list table shows it
                     ' in proper case instead.
-                    strbulder.AppendLine("<td>" & HtmlText(StrConv(CType(OPRow("PolicyNo"), String), VbStrConv.Uppercase)) & "</td>")
+                    strbulder.AppendLine("<td>" & HtmlText(StrConv(OPRow("PolicyNo").ToString, VbStrConv.Uppercase)) & "</td>")
                     strbulder.AppendLine("<td  style='width:3px'></td>")
                     If Not IsDBNull(OPRow("DoctorName")) Then
                         strbulder.AppendLine("<td >" & HtmlText(StrConv(CType(OPRow("DoctorName"), String), VbStrConv.ProperCase)) & "</td>")
@@ -314,21 +313,21 @@ Partial Public Class InsAjaxRequest
                         strbulder.AppendLine("<td style='width:5px'></td>")
                     Else
                         strbulder.AppendLine("<td style='width:5px'></td>")
-
+                        strbulder.AppendLine("<td style='width:5px'></td>")
                     End If
-                    Dim PolicyName As String = StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase).ToString
-                    strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase)) & "</td>")
-                    PolicyName = StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase).ToString
-                    strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(CType(OPRow("PolicyName"), String), VbStrConv.ProperCase)) & "</td>")
+                    Dim PolicyName As String = StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase).ToString
+                    strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "</td>")
+                    PolicyName = StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase).ToString
+                    strbulder.AppendLine("<td style='width:5px'></td>")
                     class2 = ""
-                    Dim PolicyNoDta As String = StrConv(CType(OPRow("PolicyNo"), String), VbStrConv.ProperCase).ToString
+                    Dim PolicyNoDta As String = StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase).ToString
                     ' Policy numbers longer than 10 characters are cut to their first 10, with no
                     ' ellipsis. The full number stays in the title. For example, a 14-character
                     ' number shows 10 characters on screen.
                     If PolicyNoDta.Length > 10 Then
-                        strbulder.AppendLine("<td title='" & HtmlText(StrConv(CType(OPRow("PolicyNo"), String), VbStrConv.ProperCase)) & "'>" & HtmlText(PolicyNoDta.Substring(0, 10)) & "</td>")
+                        strbulder.AppendLine("<td title='" & HtmlText(StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(PolicyNoDta.Substring(0, 10)) & "</td>")
                     Else
-                        strbulder.AppendLine("<td title='" & HtmlText(StrConv(CType(OPRow("PolicyNo"), String), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(CType(OPRow("PolicyNo"), String), VbStrConv.ProperCase)) & "</td>")
+                        strbulder.AppendLine("<td title='" & HtmlText(StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase)) & "</td>")
                     End If
 
                     strbulder.AppendLine("<td style='width:4px'></td>")
@@ -386,8 +385,8 @@ Partial Public Class InsAjaxRequest
                 End If
                 strbulder.AppendLine("        </tbody></table>")
                 strbulder.AppendLine("    </div>")
-                strbulder.AppendLine(" </div>")
             End If
+            strbulder.AppendLine(" </div>")
             ' The finished builder is kept in _strbulder as well as written out.
             _strbulder = strbulder
             ' The HTML is written once, only after both sections are built. An exception anywhere

@@ -216,13 +216,14 @@ Partial Public Class InsAjaxRequest
                         _sbAppointment.AppendLine("<td style='width:5px'></td>")
                     Else
                         _sbAppointment.AppendLine("<td style='width:5px'></td>")
+                        _sbAppointment.AppendLine("<td style='width:5px'></td>")
                     End If
 
                     PatLink = ""
 
                     _sbAppointment.AppendLine("<td style='width:5px'></td>")
                     ' Policy numbers are upper-cased here but proper-cased in the processed table.
-                    _sbAppointment.AppendLine("<td>" & HtmlText(StrConv(dr("PolicyNo"), VbStrConv.Uppercase)) & "</td>")
+                    _sbAppointment.AppendLine("<td>" & HtmlText(StrConv(dr("PolicyNo").ToString, VbStrConv.Uppercase)) & "</td>")
                     _sbAppointment.AppendLine("<td  style='width:3px'></td>")
                     'GET DOCTOR NAME
                     If Not IsDBNull(dr("DoctorName")) Then
@@ -452,15 +453,16 @@ Partial Public Class InsAjaxRequest
                         _sbAppointment.AppendLine("<td style='width:5px'></td>")
                     Else
                         _sbAppointment.AppendLine("<td style='width:5px'></td>")
+                        _sbAppointment.AppendLine("<td style='width:5px'></td>")
                     End If
 
 
-                    Dim strPolicy = StrConv(dr("PolicyName"), VbStrConv.ProperCase).ToString
+                    Dim strPolicy = StrConv(dr("PolicyName").ToString, VbStrConv.ProperCase).ToString
                     If strPolicy.Length > 20 Then
-                        _sbAppointment.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("PolicyName"), VbStrConv.ProperCase)) & "'>" & HtmlText(strPolicy) & "")
+                        _sbAppointment.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("PolicyName").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(strPolicy) & "")
                         _sbAppointment.AppendLine("</td>")
                     Else
-                        _sbAppointment.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' >" & HtmlText(StrConv(dr("PolicyName"), VbStrConv.ProperCase)) & "")
+                        _sbAppointment.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' >" & HtmlText(StrConv(dr("PolicyName").ToString, VbStrConv.ProperCase)) & "")
                         _sbAppointment.AppendLine("</td>")
                     End If
 
@@ -468,13 +470,13 @@ Partial Public Class InsAjaxRequest
 
                     PatLink = ""
 
-                    Dim strPolicyno = StrConv(dr("PolicyNo"), VbStrConv.ProperCase).ToString
+                    Dim strPolicyno = StrConv(dr("PolicyNo").ToString, VbStrConv.ProperCase).ToString
                     If strPolicyno.Length > 10 Then
                         ' Policy numbers over 10 characters are cut to 10 with no "...", and the
                         ' full value stays in the title.
-                        _sbAppointment.AppendLine("<td title='" & HtmlText(StrConv(dr("PolicyNo"), VbStrConv.ProperCase)) & "'>" & HtmlText(strPolicyno.Substring(0, 10)) & "</td>")
+                        _sbAppointment.AppendLine("<td title='" & HtmlText(StrConv(dr("PolicyNo").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(strPolicyno.Substring(0, 10)) & "</td>")
                     Else
-                        _sbAppointment.AppendLine("<td >" & HtmlText(StrConv(dr("PolicyNo"), VbStrConv.ProperCase)) & "</td>")
+                        _sbAppointment.AppendLine("<td >" & HtmlText(StrConv(dr("PolicyNo").ToString, VbStrConv.ProperCase)) & "</td>")
                     End If
 
                     _sbAppointment.AppendLine("<td style='width:4px'></td>")
@@ -591,10 +593,9 @@ Partial Public Class InsAjaxRequest
 
                 _sbAppointment.AppendLine("        </tbody></table>")
                 _sbAppointment.AppendLine("    </div>")
-                ' Closes DivDashBoardOP, which was opened before the pending table.
-                _sbAppointment.AppendLine(" </div>")
-
             End If
+            ' Closes DivDashBoardOP, which was opened before the pending table.
+            _sbAppointment.AppendLine(" </div>")
             'Ending Of Pre-Request Lists
             Dim TotRequestCount As Integer = 0
             Dim j As Integer

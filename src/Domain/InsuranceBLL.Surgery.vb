@@ -44,7 +44,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "SELECT P.PT_NO AS PatientNo, P.PTC_PHOTO AS PATIENTPHOTO, P.PTC_TITLE AS SalDesc, P.PTC_PTNAME AS PatientName," &
                 " A.IPA_PTYPE AS PType, CASE WHEN A.IPA_EXREQDATE IS NULL THEN 'N' ELSE 'E' END AS ExtendStatus," &
                 " AG.YEARAGE AS YearAge, AG.MONTHAGE AS MonthAge, AG.DAYAGE AS DayAge," &
-                " T.TPC_NAME AS TpaName, I.INC_DESC AS InsDesc, NVL(PO.POC_NAME, '') AS PolicyName, NVL(A.IPA_POLICYNO, '') AS PolicyNo," &
+                " T.TPC_NAME AS TpaName, I.INC_DESC AS InsDesc, PO.POC_NAME AS PolicyName, A.IPA_POLICYNO AS PolicyNo," &
                 " D.DOC_NAME AS DoctorName, A.IPA_BEDNO AS BedNo, A.IPA_REQAMT AS PreReqAmnt, A.IPA_APPRAMT AS ApprAmnt," &
                 " A.IPA_SLNO AS PreReqSlNo, A.IPA_STATUS AS PreReqStatus, A.IPA_QUERYASKTO AS IQC_QUERYASKTO" &
                 " FROM INS_PREAPPROVAL A JOIN PATIENT P ON P.PT_NO = A.PT_NO JOIN PATIENT_AGE AG ON AG.PT_NO = A.PT_NO" &

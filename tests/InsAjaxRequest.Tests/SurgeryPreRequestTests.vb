@@ -74,6 +74,13 @@ Public Class SurgeryPreRequestTests
         Return {html.Substring(0, i), html.Substring(i)}
     End Function
 
+    ''' <summary>
+    ''' The number of cells in each table row of html, header rows included, e.g. "23,23".
+    ''' </summary>
+    Private Shared Function CellsPerRow(ByVal html As String) As String
+        Return String.Join(",", html.Split({"<tr"}, StringSplitOptions.None).Skip(1).Select(Function(row) Regex.Matches(row, "<t[dh][ >]").Count))
+    End Function
+
     Private Shared Function Counts(ByVal html As String) As String
         Return Values(html, "class='SummaryCount' page_code='(\w+'>\d+)<").Replace("'>", "=")
     End Function
@@ -201,9 +208,9 @@ Public Class SurgeryPreRequestTests
     Public Sub PARequestListsPendingAndProcessedPreRequestsWithTheirSummary()
         Reset()
         AddPreRequest(21, "N", "0000000701", tpa:="STP1", ins:="SIN1", policy:="SPO1", policyNo:="pol-9", ptype:="VV", amount:=1500.5D, extended:=True)
-        AddPreRequest(22, "I", "0000000702")
+        AddPreRequest(22, "I", "0000000702", ins:=Nothing)
         AddPreRequest(23, "E", "0000000702", askTo:="D")
-        AddPreRequest(24, "S", "0000000702")
+        AddPreRequest(24, "S", "0000000702", ins:=Nothing)
         AddPreRequest(25, "A", "0000000701", policy:="SPO1", policyNo:="pol-9", approved:=1200D)
         AddPreRequest(26, "R", "0000000702")
         AddPreRequest(27, "Q", "0000000702", askTo:="N")
@@ -214,6 +221,8 @@ Public Class SurgeryPreRequestTests
         Dim lists As String() = Split(html, "<h1>Pre-Approval Requests ")
         Assert.Equal("N,I,E", Values(lists(0), "data-screen='(\w)'"))
         Assert.Equal("S,A,R,Q,D,W", Values(lists(1), "data-screen='(\w)'"))
+        Assert.Equal("23,23,23,23", CellsPerRow(lists(0)))
+        Assert.Equal("25,25,25,25,25,25,25", CellsPerRow(lists(1)))
         Assert.Equal("NPRE=1,SPRE=1,APRE=1,RPRE=1,QPRE=1,DPRE=1,WPRE=1,IPRE=1,EPRE=1,TPRE=9", Counts(html))
 
         Assert.Contains(Photo701, lists(0))
@@ -237,15 +246,17 @@ Public Class SurgeryPreRequestTests
     Public Sub DashBoardPreRequestListsPendingAndProcessedPreRequests()
         Reset()
         AddPreRequest(21, "N", "0000000701", policy:="SPO1", policyNo:="pol-9", amount:=1500.5D)
-        AddPreRequest(22, "E", "0000000702", extended:=True)
+        AddPreRequest(22, "E", "0000000702", ins:=Nothing, extended:=True)
         AddPreRequest(23, "A", "0000000701", approved:=1200D, extended:=True)
-        AddPreRequest(24, "W", "0000000702")
+        AddPreRequest(24, "W", "0000000702", ins:=Nothing)
         AddPreRequest(25, "S", "0000000702", requested:=Today.AddDays(-1))
 
         Dim html As String = GetPage("ReqType=INS_DashBoardPreRequest&Status=All&FilterBy=ALL&FDate=" & Dmy(Today))
         Dim lists As String() = Split(html, "<h1>Pre-Approval Requests</h1>")
         Assert.Equal("21,22", Values(lists(0), "data-ReqNo='(\d+)'"))
         Assert.Equal("23,24", Values(lists(1), "data-ReqNo='(\d+)'"))
+        Assert.Equal("21,21,21", CellsPerRow(lists(0)))
+        Assert.Equal("23,23,23", CellsPerRow(lists(1)))
         Assert.Contains(Photo701, lists(0))
         Assert.Contains(Photo701, lists(1))
         Assert.Contains("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;'>Gold Plan</td>", lists(0))
