@@ -473,6 +473,7 @@ Partial Class InsAjaxRequest
                         If IsDBNull(row1("INS_DATE")) = False Then
                             strHtml.AppendLine("<td>" & HttpUtility.HtmlEncode(StrConv(row1("INS_DATE"), VbStrConv.ProperCase, 0)) & "</td>")
                         End If
+                        strHtml.AppendLine("<td style='width:5px'></td>")
                         ' A null sent date still writes an empty cell, so Priority and Status keep
                         ' their columns.
                         If IsDBNull(row1("INS_SENDDATE")) = False Then
@@ -527,7 +528,7 @@ Partial Class InsAjaxRequest
                         ElseIf row1("INC_CLOSE") = "E" Then
                             strHtml.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                         ElseIf row1("INC_CLOSE") = "W" Then
-                            strHtml.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='Internal Query Replied'>Ext. Query Submitted</div></td>")
+                            strHtml.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                         End If
 
 
@@ -543,8 +544,8 @@ Partial Class InsAjaxRequest
                     End If
                     strHtml.AppendLine("        </tbody></table>")
                     strHtml.AppendLine("    </div>")
-                    strHtml.AppendLine(" </div>")
                 End If
+                strHtml.AppendLine(" </div>")
 
             End If
             ' The HTML is written only once the whole builder is complete, so a failure anywhere

@@ -215,6 +215,8 @@ Partial Class InsAjaxRequest
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(drPending("BKD_DATE")) Then
                         sb.AppendLine("<td>" & HtmlText(StrConv(drPending("BKD_DATE"), VbStrConv.ProperCase)) & "</td>")
+                    Else
+                        sb.AppendLine("<td style='width:5px'></td>")
                     End If
                     ' The PLink cell carries patient number, request serial and status as data
                     ' attributes. All three are encoded because they sit inside single-quoted
@@ -244,7 +246,6 @@ Partial Class InsAjaxRequest
                     ElseIf drPending("INS_STATUS") = "E" Then
                         sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                     End If
-                    sb.AppendLine("</tr>")
                     sb.AppendLine("</tr>")
                 Next
                 ' iCount is zero only when no row matched the filter. The colspan is wider than
@@ -388,9 +389,8 @@ Partial Class InsAjaxRequest
                     ElseIf drPending("INS_STATUS") = "E" Then
                         sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                     ElseIf drPending("INS_STATUS") = "W" Then
-                        sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='Internal Query Replied'>Ext. Query Submitted</div></td>")
+                        sb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                     End If
-                    sb.AppendLine("</tr>")
                     sb.AppendLine("</tr>")
                 Next
                 If iCount = 0 Then
@@ -398,10 +398,10 @@ Partial Class InsAjaxRequest
                     sb.AppendLine("<td colspan='26' style='text-align:center'>No  Surgery Requests !</td>")
                     sb.AppendLine("</tr>")
                 End If
+                sb.AppendLine("        </tbody></table>")
+                sb.AppendLine("    </div>")
             End If
 
-            sb.AppendLine("        </tbody></table>")
-            sb.AppendLine("    </div>")
             ' This closes DivDashBoardOP, which is opened before either section.
             sb.AppendLine(" </div>")
 

@@ -779,7 +779,7 @@ Partial Class InsAjaxRequest
                         ElseIf AppRows("INC_CLOSE") = "E" Then
                             sb.AppendLine("<td><div class='Completed RowLegend'style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                         ElseIf AppRows("INC_CLOSE") = "W" Then
-                            sb.AppendLine("<td><div class='Completed RowLegend' style='background: #CCC !important' title='Internal Query Submitted'>Ext. Query Submitted</div></td>")
+                            sb.AppendLine("<td><div class='Completed RowLegend' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                         End If
                         sb.AppendLine("<td>")
                         If VIPType = "Vi" Then
@@ -843,8 +843,8 @@ Partial Class InsAjaxRequest
 
                     sb.AppendLine("        </tbody></table>")
                     sb.AppendLine("    </div>")
-                    sb.AppendLine(" </div>")
                 End If
+                sb.AppendLine(" </div>")
                 Dim TotalCount As Integer = 0
                 Dim DocCount As Integer = 0
                 Dim DocName As String = ""

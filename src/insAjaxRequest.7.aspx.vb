@@ -358,6 +358,8 @@ Partial Class InsAjaxRequest
                     htmlSb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(rRow("BKD_DATE")) Then
                         htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(StrConv(rRow("BKD_DATE"), VbStrConv.ProperCase)) & "</td>")
+                    Else
+                        htmlSb.AppendLine("<td style='width:5px'></td>")
                     End If
 
                     qstr = ""
@@ -499,8 +501,6 @@ Partial Class InsAjaxRequest
                     ' (apprfilepath) exist; neither path is written into the markup.
                     htmlSb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(rRow("sfilepath")) = True, "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_PatientAttach' />") & "" & IIf(IsDBNull(rRow("apprfilepath")) = True, "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
 
-
-                    htmlSb.AppendLine("</tr>")
 
                     htmlSb.AppendLine("</tr>")
                 Next
@@ -718,7 +718,7 @@ Partial Class InsAjaxRequest
                     ElseIf rRow("INS_STATUS") = "E" Then
                         htmlSb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: rgba(88, 77, 252, 0.39) !important' title='Internal Query Replied'>Int. Query Replied</div></td>")
                     ElseIf rRow("INS_STATUS") = "W" Then
-                        htmlSb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='Internal Query Replied'>Ext. Query Submitted</div></td>")
+                        htmlSb.AppendLine("<td><div class='Completed Legend1 LGShadow' style='background: #CCC !important' title='External Query Submitted'>Ext. Query Submitted</div></td>")
                     End If
 
 
@@ -820,8 +820,6 @@ Partial Class InsAjaxRequest
 
 
                     htmlSb.AppendLine("</tr>")
-
-                    htmlSb.AppendLine("</tr>")
                 Next
                 ' The colspan of 22 matches the wider table only when the placeholder row is the
                 ' only row.
@@ -831,14 +829,11 @@ Partial Class InsAjaxRequest
                     htmlSb.AppendLine("</tr>")
                 End If
 
+                ' These tags close the main list's table and wrapper; the pending section closes
+                ' its own table inside its block.
+                htmlSb.AppendLine("        </tbody></table>")
+                htmlSb.AppendLine("    </div>")
             End If
-
-
-
-            ' These tags close the main list's table and wrapper. They are written whether or not
-            ' that section ran; the pending section closes its own table inside its block.
-            htmlSb.AppendLine("        </tbody></table>")
-            htmlSb.AppendLine("    </div>")
 
 
             htmlSb.AppendLine(" </div>")

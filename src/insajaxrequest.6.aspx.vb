@@ -169,6 +169,8 @@ Partial Public Class InsAjaxRequest
 
                 If Not IsDBNull(dr("INS_DATE")) Then
                     strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(StrConv(dr("INS_DATE"), vbProperCase)) & "</td>")
+                Else
+                    strHTML.AppendLine("<td>" & "" & "</td>")
                 End If
 
                 Rowcolr = ""

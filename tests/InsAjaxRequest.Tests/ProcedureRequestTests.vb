@@ -325,7 +325,7 @@ Public Class ProcedureRequestTests
         Assert.Contains("<td>Gulf Tpa</td>", pending)
         Assert.Contains("<td>01-Nov-2026</td>", pending)
         Assert.Equal(6, Count(sent, "class='PLink'"))
-        Assert.Contains("<td>09-Nov-2026</td>" & vbLf & "<td>29-Nov-2026</td>", sent)
+        Assert.Contains("<td>09-Nov-2026</td>" & vbLf & "<td style='width:5px'></td>" & vbLf & "<td>29-Nov-2026</td>", sent)
         Assert.Contains("<div title='Completed' class='Arrived RowLegend'>Completed</div>", sent)
         Assert.Contains(">Ext. Query Submitted</div>", sent)
         Assert.Contains("<img src='http://127.0.0.1:8080/Images/PatientPhoto/p701.jpg'", sent)
