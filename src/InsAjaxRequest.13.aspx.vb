@@ -82,6 +82,7 @@ Partial Class InsAjaxRequest
             ' Select() with no filter returns every row, in table order.
             For Each dr As DataRow In dt.Select()
                 count = count + 1
+                sb.AppendLine("<tr>")
                 ' count doubles as the 1-based serial number shown in the SI# column.
                 sb.AppendLine("<td>" & count & "</td>")
 
@@ -178,6 +179,7 @@ Partial Class InsAjaxRequest
 
             For Each dr As DataRow In dt.Select()
                 count = count + 1
+                sb.AppendLine("<tr>")
                 sb.AppendLine("<td>" & count & "</td>")
 
                 dtFD = genfun.GetDateString(dr("SUBDATE"), "dd/MM/yyyy")
@@ -265,6 +267,7 @@ Partial Class InsAjaxRequest
             Dim dtFD As String
             For Each dr As DataRow In tabDoctorTab.Select()
                 count = count + 1
+                sb.AppendLine("<tr>")
                 sb.AppendLine("<td>" & count & "</td>")
                 dtFD = genfun.GetDateString(dr("SUBDATE"), "dd/MM/yyyy")
                 sb.AppendLine("<td>" & dtFD & "</td>")

@@ -272,6 +272,7 @@ Partial Public Class InsAjaxRequest
             Dim row As DataRow
             For Each row In dtFiles.Select
                 intrw = intrw + 1
+                body_int.AppendLine("<tr>")
                 body_int.AppendLine("<td align='center' style='width: 2%;'>" & intrw & "</td>")
                 Dim strDate = oGenFunction.GetDateString(row("RESUBDATE"), "dd/MM/yyyy")
                 body_int.AppendLine("<td style='padding-left: 1%;'>" & strDate & "</td>")

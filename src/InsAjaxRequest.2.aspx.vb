@@ -93,7 +93,7 @@ Partial Public Class InsAjaxRequest
             ' table never renders with only its header.
             If sno = 0 Then
                 str.AppendLine("<tr style='cursor:default'>")
-                str.AppendLine("<td colspan='5' style='text-align:left'>No Data Found !</td>")
+                str.AppendLine("<td colspan='9' style='text-align:left'>No Data Found !</td>")
                 str.AppendLine("</tr>")
             End If
             str.AppendLine("        </tbody></table>")
@@ -171,7 +171,7 @@ Partial Public Class InsAjaxRequest
             Next
             If sno = 0 Then
                 str.AppendLine("<tr style='cursor:default'>")
-                str.AppendLine("<td colspan='5' style='text-align:left'>No Data Found !</td>")
+                str.AppendLine("<td colspan='9' style='text-align:left'>No Data Found !</td>")
                 str.AppendLine("</tr>")
             End If
             str.AppendLine("        </tbody></table>")
@@ -247,7 +247,7 @@ Partial Public Class InsAjaxRequest
             Next
             If sno = 0 Then
                 str.AppendLine("<tr style='cursor:default'>")
-                str.AppendLine("<td colspan='5' style='text-align:left'>No Data Found !</td>")
+                str.AppendLine("<td colspan='9' style='text-align:left'>No Data Found !</td>")
                 str.AppendLine("</tr>")
             End If
             str.AppendLine("        </tbody></table>")
@@ -323,7 +323,7 @@ Partial Public Class InsAjaxRequest
             Next
             If sno = 0 Then
                 str.AppendLine("<tr style='cursor:default'>")
-                str.AppendLine("<td colspan='5' style='text-align:left'>No Data Found !</td>")
+                str.AppendLine("<td colspan='9' style='text-align:left'>No Data Found !</td>")
                 str.AppendLine("</tr>")
             End If
             str.AppendLine("        </tbody></table>")
@@ -377,10 +377,10 @@ Partial Public Class InsAjaxRequest
             str.AppendLine("   <table>")
             str.AppendLine("       <tbody>")
             str.AppendLine("           <tr>")
-            str.AppendLine("               <td style='width23%'>")
+            str.AppendLine("               <td style='width:23%'>")
             ' All filters are passed as "ALL" or empty, so the chart counts every procedure
             ' request in the date range.
-            dtProcedureRequest = ObjInsBll.GetProcedureRequests(CDate(Fdate), CDate(Tdate), "ALL", "", "", "", "", "ALL", "ALL")
+            dtProcedureRequest = ObjInsBll.GetProcedureRequests(reqDate, tReqDate, "ALL", "", "", "", "", "ALL", "ALL")
 
             ' The chart element is written inside the first table cell. Its set elements give one
             ' bar per status, in the fixed order Pending, Sent, Completed.
@@ -411,19 +411,18 @@ Partial Public Class InsAjaxRequest
             ' The remaining two cells are written empty, so the outer table always has three
             ' columns.
             str.AppendLine("               </td>")
-            str.AppendLine("               <td style='width23%'>")
+            str.AppendLine("               <td style='width:23%'>")
             str.AppendLine("               </td>")
-            str.AppendLine("               <td style='width23%'>")
+            str.AppendLine("               <td style='width:23%'>")
             str.AppendLine("               </td>")
             str.AppendLine("           </tr>")
             str.AppendLine("       </tbody>")
             str.AppendLine("   </table>")
             str.AppendLine("</div>")
-            ' The same range is passed here as the already parsed reqDate and tReqDate. The
-            ' procedure and pre-approval calls receive CDate of the strings instead.
+            ' Every call gets the range as the already parsed reqDate and tReqDate.
             dtSurgeryRequest = ObjInsBll.GetSurgeryRequests("ALL", "", "", "", "", reqDate, tReqDate, "", "")
 
-            dtRoomTransferRequest = ObjInsBll.GetPreapprovalRequestList(CDate(Fdate), CDate(Tdate), "ALL", "", "", "")
+            dtRoomTransferRequest = ObjInsBll.GetPreapprovalRequestList(reqDate, tReqDate, "ALL", "", "", "")
             Response.Write(str.ToString())
         Catch ex As Exception
             ' As in the reimbursement methods, any failure, including the reversed-range check, is

@@ -159,6 +159,7 @@ Partial Public Class InsAjaxRequest
 
             For Each _drow As DataRow In dt1.Select()
                 _index = _index + 1
+                sbDiagnosisList.AppendLine("<tr>")
                 sbDiagnosisList.AppendLine("<td>" & _index & "</td>")
                 sbDiagnosisList.AppendLine("<td>" & HttpUtility.HtmlEncode(Convert.ToString(_drow("DOCNAME"))) & "</td>")
                 sbDiagnosisList.AppendLine("<td>" & HttpUtility.HtmlEncode(Convert.ToString(_drow("DIAGNOSIS"))) & "</td>")

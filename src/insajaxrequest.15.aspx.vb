@@ -176,7 +176,7 @@ Partial Public Class InsAjaxRequest
                 ' With ALL, only status R rows are listed. Otherwise the status must equal the
                 ' first letter of FilterBy, which is R in practice because this section is shown
                 ' for no other filter. The bill filter is added only when a bill number was given.
-                For Each drBill As DataRow In IIf(FilterBy = "ALL", dtrequest.Select("reimb_status='R'" & IIf(bill_no = "", "", " and billno='" & bill_no & "'")), dtrequest.Select("reimb_status='" & FilterBy.Substring(0, 1) & "'" & IIf(bill_no = "", "", " and billno='" & bill_no & "'")))
+                For Each drBill As DataRow In IIf(FilterBy = "ALL", dtrequest.Select("reimb_status='R'" & IIf(bill_no = "", "", " and billno='" & bill_no.Replace("'", "''") & "'")), dtrequest.Select("reimb_status='" & FilterBy.Substring(0, 1) & "'" & IIf(bill_no = "", "", " and billno='" & bill_no.Replace("'", "''") & "'")))
                     i = i + 1
                     strBuilder.AppendLine("<tr>")
                     strBuilder.AppendLine("<td>" & i & "</td>")
@@ -305,7 +305,7 @@ Partial Public Class InsAjaxRequest
 
                 ' With ALL, every fetched row is taken, or only the matching bill when one was
                 ' given. Otherwise rows are filtered by the first letter of FilterBy.
-                For Each drBill As DataRow In IIf(FilterBy = "ALL", IIf(bill_no = "", dtFBcompleted.Rows, dtFBcompleted.Select("billno='" & bill_no & "'")), dtFBcompleted.Select("reimb_status='" & FilterBy.Substring(0, 1) & "'" & IIf(bill_no = "", "", " and billno='" & bill_no & "'")))
+                For Each drBill As DataRow In IIf(FilterBy = "ALL", IIf(bill_no = "", dtFBcompleted.Rows, dtFBcompleted.Select("billno='" & bill_no.Replace("'", "''") & "'")), dtFBcompleted.Select("reimb_status='" & FilterBy.Substring(0, 1) & "'" & IIf(bill_no = "", "", " and billno='" & bill_no.Replace("'", "''") & "'")))
                     ' Statuses R and Y are skipped, so this table shows C and A rows. A row with
                     ' any other status is still rendered, but without a form type or a status
                     ' legend.
@@ -402,9 +402,9 @@ Partial Public Class InsAjaxRequest
                 End If
                 strBuilder.AppendLine("        </tbody></table>")
                 strBuilder.AppendLine("    </div>")
-                strBuilder.AppendLine(" </div>")
 
             End If
+            strBuilder.AppendLine(" </div>")
             Dim dtSubmitAtt As DataTable
             Dim intTotalRequest As Integer = 0
             Dim strSelectCommand As String = ""
@@ -422,20 +422,20 @@ Partial Public Class InsAjaxRequest
             ' fetch, while Processed and Acknowledged come from the second. The total is R + C + A
             ' only, so 4 requests, 2 processed and 3 acknowledged show 9. Rows with any other
             ' status are left out.
-            intCount = dtrequest.Select("[reimb_status]='R'" & IIf(bill_no = "", "", " and billno='" & bill_no & "'")).Count()
+            intCount = dtrequest.Select("[reimb_status]='R'" & IIf(bill_no = "", "", " and billno='" & bill_no.Replace("'", "''") & "'")).Count()
             intTotalRequest = intTotalRequest + intCount
             strBuilder.AppendLine("     	<div class='SummaryCount' page_code='R'>" & intCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote' page_code='R'>Requests</div>          ")
             strBuilder.AppendLine("     </div>")
 
-            intCount = dtFBcompleted.Select("[reimb_status]='C'" & IIf(bill_no = "", "", " and billno='" & bill_no & "'")).Count()
+            intCount = dtFBcompleted.Select("[reimb_status]='C'" & IIf(bill_no = "", "", " and billno='" & bill_no.Replace("'", "''") & "'")).Count()
             intTotalRequest = intTotalRequest + intCount
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
             strBuilder.AppendLine("     	<div class='SummaryCount' page_code='C'>" & intCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote' page_code='C'>Processed</div>          ")
             strBuilder.AppendLine("     </div>")
 
-            intCount = dtFBcompleted.Select("[reimb_status]='A'" & IIf(bill_no = "", "", " and billno='" & bill_no & "'")).Count()
+            intCount = dtFBcompleted.Select("[reimb_status]='A'" & IIf(bill_no = "", "", " and billno='" & bill_no.Replace("'", "''") & "'")).Count()
             intTotalRequest = intTotalRequest + intCount
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
             strBuilder.AppendLine("     	<div class='SummaryCount' page_code='A'>" & intCount & "</div>")
