@@ -18,7 +18,7 @@ Imports System.Web.SessionState
 Partial Class InsAjaxRequest
     Inherits System.Web.UI.Page
     Implements IRequiresSessionState
-#Region "Demo"
+#Region "Procedure Request Dashboard"
 
     ''' <summary>
     ''' Writes the procedure-request dashboard HTML straight into the response. ppage "Insprereq"

@@ -1,9 +1,9 @@
 Imports System.IO
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Web.Script.Serialization
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Security
-Imports Cylaza.Sysatro.CAS.Domain.DoctorBLL
+Imports Cylaza.Mediware.CAS.Domain.DoctorBLL
 Imports System.Web.Services
 Imports System.Web.Script.Services
 Imports System.Net.Mail

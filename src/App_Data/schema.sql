@@ -75,7 +75,7 @@ CREATE TABLE DOCTOR (
   SP_CODE VARCHAR2(10)
 );
 
--- Look-ups (issue: look-up lists)
+-- Look-ups
 -- Schemes: SCC_VALIDATEDEPTMAXLIMIT (Y/N) whether the department maximum is checked,
 -- SCN_VALIDITYDAYS how long an approval under the scheme holds.
 CREATE TABLE SCHEME (
@@ -174,7 +174,7 @@ CREATE TABLE INS_DOCUMENT (
   IDD_DATE DATE NOT NULL
 );
 
--- Procedure requests (issue: pre-approval requests and dashboards)
+-- Procedure requests
 -- INC_CLOSE: N not sent, I/E internal query asked/replied (the pending list); S sent,
 -- Q/D/W external query asked/replied/submitted, R rejected, Y completed (the sent list).
 -- IQC_QUERYASKTO: I insurance, D doctor, N nurse. INS_VIPTYPE: VI or VV.
@@ -214,7 +214,7 @@ CREATE TABLE INS_PROCEDURE_LINE (
   KEY (INC_SLNO)
 );
 
--- Surgery, pre-requests and pre-approvals (issue: pre-approval requests and dashboards)
+-- Surgery, pre-requests and pre-approvals
 -- Surgery requests: one per theatre booking. INS_STATUS P Pending, I Int. Query Asked,
 -- E Int. Query Replied (the pending list); S Sent, A Approved, R Rejected, Q Ext. Query Asked,
 -- D Ext. Query Replied, W Ext. Query Submitted. PTYPE VI/VV marks a VIP/VVIP patient.
@@ -265,7 +265,7 @@ CREATE TABLE INS_PREAPPROVAL (
   IPA_REMARKS VARCHAR2(200)
 );
 
--- E-claim and reimbursement (issue: e-claim files and bills)
+-- E-claim and reimbursement
 -- Remittance files uploaded from the e-claim portal. ECF_STATUS 1 = a resubmission file, any other
 -- value a submission file; ECF_DATE is the upload date (shown as the submission or resubmission date).
 CREATE TABLE EC_FILE (

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' E-claim files and bills, reimbursement status and reimbursement requests (issue 5).
+''' E-claim files and bills, reimbursement status and reimbursement requests.
 ''' </summary>
 Public Class EClaimTests
 
