@@ -327,7 +327,7 @@ Partial Public Class InsAjaxRequest
                 strWriter.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                strWriter.AppendLine("<li><a href=""javascript:InsertScheme('" & JsArg(dr("SCHEMECODE")) & "','" & JsArg(dr("SCHEMENAME")) & "');"">" & HighlightTerm(dr("SCHEMENAME").ToString(), sWord) & "</a></li>")
+                strWriter.AppendLine("<li><a href=""javascript:InsertScheme('" & JsArg(dr("SCHEMECODE")) & "','" & JsArg(dr("SCHEMENAME")) & "');"">" & HighlightMatch(dr("SCHEMENAME").ToString(), sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 strWriter.AppendLine("</Ul>")
@@ -353,7 +353,7 @@ Partial Public Class InsAjaxRequest
                 strWriter.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                strWriter.AppendLine("<li><a href=""javascript:InsertinOrganisation('" & JsArg(dr("ORGANISATIONCODE")) & "','" & JsArg(dr("ORGANISATION")) & "');"">" & HighlightTerm(dr("ORGANISATION").ToString(), sWord) & "</a></li>")
+                strWriter.AppendLine("<li><a href=""javascript:InsertinOrganisation('" & JsArg(dr("ORGANISATIONCODE")) & "','" & JsArg(dr("ORGANISATION")) & "');"">" & HighlightMatch(dr("ORGANISATION").ToString(), sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 strWriter.AppendLine("</Ul>")
@@ -374,32 +374,5 @@ Partial Public Class InsAjaxRequest
     Private Shared Function JsArg(ByVal value As Object) As String
         Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
     End Function
-
-    ''' <summary>
-    ''' Returns the text HTML-encoded, with every case-insensitive occurrence of sWord wrapped in a
-    ''' red span. An empty or null sWord just encodes the whole text. Callers pass ToString() of the
-    ''' column, so a DBNull value arrives as an empty string.
-    ''' </summary>
-    Private Shared Function HighlightTerm(ByVal text As String, ByVal sWord As String) As String
-        Dim sb As New System.Text.StringBuilder
-        Dim pos As Integer = 0
-        If Not String.IsNullOrEmpty(sWord) Then
-            ' Regex.Escape makes characters such as "." or "(" in the typed word match literally.
-            ' Matches come back left to right and never overlap, so pos only moves forward and the
-            ' Substring length is never negative.
-            For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(sWord), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-                sb.Append(HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-                ' The span shows sWord, not the matched text, so the highlighted part takes the
-                ' typed casing. For example, "ins" in "Gulf INS" is displayed as "Gulf ins".
-                sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(sWord)).Append("</span>")
-                pos = m.Index + m.Length
-            Next
-        End If
-        ' Encodes whatever follows the last match. When there are no matches, that is the whole
-        ' text.
-        sb.Append(HttpUtility.HtmlEncode(text.Substring(pos)))
-        Return sb.ToString()
-    End Function
-
 
 End Class

@@ -304,7 +304,7 @@ Partial Class InsAjaxRequest
         Dim sbReg As New StringBuilder
         Try
             ' The search text is upper-cased and its single quotes doubled before lookup.
-            ' HighlightWord gets the raw sWord, and since it matches case-insensitively it still
+            ' HighlightMatch gets the raw sWord, and since it matches case-insensitively it still
             ' finds the text in upper-case names.
             tab = instbl.GetTPA(sWord.ToUpper().Replace("'", "''"))
             If tab.Rows.Count > 0 And Not IsNothing(tab) Then
@@ -315,7 +315,7 @@ Partial Class InsAjaxRequest
                 ' Name and code are JavaScript-string-encoded first, then attribute-encoded. The
                 ' browser decodes the attribute before running the script, so this order leaves a
                 ' valid, escaped JS literal. Swapping the two would break names containing quotes.
-                sbReg.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTPAForChart('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("NAME").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(dr("CODE")))) & "');"">" & HighlightWord(dr("NAME").ToString(), sWord) & "</a></li>")
+                sbReg.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertTPAForChart('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("NAME").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(dr("CODE")))) & "');"">" & HighlightMatch(dr("NAME").ToString(), sWord) & "</a></li>")
             Next
             If tab.Rows.Count > 0 Then sbReg.AppendLine("</Ul>")
             Response.Write(sbReg.ToString())
@@ -341,7 +341,7 @@ Partial Class InsAjaxRequest
             End If
             ' Unlike the administrator list, every returned row is listed, with no TYPE filter.
             For Each dr As DataRow In tab.Rows
-                sbReg.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInsuranceForChart('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("NAME").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(dr("CODE")))) & "');"">" & HighlightWord(dr("NAME").ToString(), sWord) & "</a></li>")
+                sbReg.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInsuranceForChart('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("NAME").ToString())) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(dr("CODE")))) & "');"">" & HighlightMatch(dr("NAME").ToString(), sWord) & "</a></li>")
             Next
             If tab.Rows.Count > 0 Then sbReg.AppendLine("</Ul>")
             Response.Write(sbReg.ToString())
@@ -351,31 +351,6 @@ Partial Class InsAjaxRequest
         End Try
 
     End Sub
-    ''' <summary>
-    ''' Returns text HTML-encoded, with each case-insensitive occurrence of word wrapped in a red
-    ''' span. For example, text "AL CARE" and word "CARE" give "AL &lt;span
-    ''' style='color:red'&gt;CARE&lt;/span&gt;".
-    ''' </summary>
-    Private Function HighlightWord(ByVal text As String, ByVal word As String) As String
-        ' An empty word returns the encoded text unchanged. It would also make an empty pattern
-        ' that matches at every position.
-        If String.IsNullOrEmpty(word) Then Return HttpUtility.HtmlEncode(text)
-        Dim sbOut As New StringBuilder
-        Dim last As Integer = 0
-        ' Regex.Escape makes characters such as "." or "(" in the typed text match literally.
-        For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
-            ' Each plain segment is encoded on its own so the span markup stays raw while the text
-            ' stays escaped.
-            sbOut.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            sbOut.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(word)).Append("</span>")
-            ' Matches do not overlap, so last only moves forward and each Substring length stays
-            ' non-negative.
-            last = m.Index + m.Length
-        Next
-        ' Writes the tail after the last match. With no matches this is the whole text, encoded.
-        sbOut.Append(HttpUtility.HtmlEncode(text.Substring(last)))
-        Return sbOut.ToString()
-    End Function
     ''' <summary>
     ''' Lists held bills for a date range as an HTML table, using the same date fallbacks as the
     ''' other reports. Company and TPA are optional and are passed to GetSubmissionEclaim as empty

@@ -195,12 +195,12 @@ Partial Class InsAjaxRequest
                             sno += 1
                             sb.AppendLine("      <tr>")
                             sb.AppendLine("      <td style='width:2%;text-align:center'>" & sno & "</td>")
-                            sb.AppendLine("      <td style='width:5%;'>" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INS_POLICYNO")), "", StrConv(dtInspreqlist.Rows(slm)("INS_POLICYNO").ToString(), VbStrConv.ProperCase))) & "</td>")
-                            sb.AppendLine("      <td style='width:5%;'>" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("PatientNo")), "", StrConv(dtInspreqlist.Rows(slm)("PatientNo").ToString(), VbStrConv.ProperCase))) & "</td>")
+                            sb.AppendLine("      <td style='width:5%;'>" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INS_POLICYNO")), "", StrConv(dtInspreqlist.Rows(slm)("INS_POLICYNO").ToString(), VbStrConv.ProperCase))) & "</td>")
+                            sb.AppendLine("      <td style='width:5%;'>" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("PatientNo")), "", StrConv(dtInspreqlist.Rows(slm)("PatientNo").ToString(), VbStrConv.ProperCase))) & "</td>")
 
                             ' The name cell is left open so the VIP icon below lands inside it.
                             ' The cell is closed after the icon.
-                            sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 110px;' title='" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("PTC_PTNAME")), "", StrConv(dtInspreqlist.Rows(slm)("PTC_PTNAME").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("PTC_PTNAME")), "", StrConv(dtInspreqlist.Rows(slm)("PTC_PTNAME").ToString(), VbStrConv.ProperCase))))
+                            sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 110px;' title='" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("PTC_PTNAME")), "", StrConv(dtInspreqlist.Rows(slm)("PTC_PTNAME").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("PTC_PTNAME")), "", StrConv(dtInspreqlist.Rows(slm)("PTC_PTNAME").ToString(), VbStrConv.ProperCase))))
 
                             ' ProperCase turns "VI", "vi" or "Vi" into "Vi", and "VV" into "Vv".
                             ' This lets the comparison ignore the stored case.
@@ -212,9 +212,9 @@ Partial Class InsAjaxRequest
                             End If
 
                             sb.AppendLine("</td>")
-                            sb.AppendLine("      <td style='width:5%;'>" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("TPA_NAME")), "", StrConv(dtInspreqlist.Rows(slm)("TPA_NAME").ToString(), VbStrConv.ProperCase))) & "</td>")
-                            sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 60px;' title='" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INC_DESC")), "", StrConv(dtInspreqlist.Rows(slm)("INC_DESC").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INC_DESC")), "", StrConv(dtInspreqlist.Rows(slm)("INC_DESC").ToString(), VbStrConv.ProperCase))) & "</td>")
-                            sb.AppendLine("      <td style='width:5%;'> " & HtmlEncodeValue(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INS_DATE")), "", StrConv(dtInspreqlist.Rows(slm)("INS_DATE").ToString(), VbStrConv.ProperCase))) & "</td>")
+                            sb.AppendLine("      <td style='width:5%;'>" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("TPA_NAME")), "", StrConv(dtInspreqlist.Rows(slm)("TPA_NAME").ToString(), VbStrConv.ProperCase))) & "</td>")
+                            sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 60px;' title='" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INC_DESC")), "", StrConv(dtInspreqlist.Rows(slm)("INC_DESC").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INC_DESC")), "", StrConv(dtInspreqlist.Rows(slm)("INC_DESC").ToString(), VbStrConv.ProperCase))) & "</td>")
+                            sb.AppendLine("      <td style='width:5%;'> " & HtmlText(IIf(IsDBNull(dtInspreqlist.Rows(slm)("INS_DATE")), "", StrConv(dtInspreqlist.Rows(slm)("INS_DATE").ToString(), VbStrConv.ProperCase))) & "</td>")
                             ' These flags are declared inside the loop, so they restart at 0 for
                             ' every request row.
                             Dim PricePType_Y As Integer = 0
@@ -312,8 +312,8 @@ Partial Class InsAjaxRequest
                                     sb.AppendLine("      <td style='width:5%;'></td>")
                                     sb.AppendLine("      <td style='width:5%;'></td>")
                                 End If
-                                sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(IIf(IsDBNull(dtReqdtls.Rows(ki)("PDC_DESC")), "", StrConv(dtReqdtls.Rows(ki)("PDC_DESC").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlEncodeValue(IIf(IsDBNull(dtReqdtls.Rows(ki)("PDC_DESC")), "", StrConv(dtReqdtls.Rows(ki)("PDC_DESC").ToString(), VbStrConv.ProperCase))) & "</td>")
-                                sb.AppendLine("      <td style='width:5%;'>" & HtmlEncodeValue(IIf(IsDBNull(dtReqdtls.Rows(ki)("PRN_QTY")), "", dtReqdtls.Rows(ki)("PRN_QTY").ToString())) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(IIf(IsDBNull(dtReqdtls.Rows(ki)("PDC_DESC")), "", StrConv(dtReqdtls.Rows(ki)("PDC_DESC").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlText(IIf(IsDBNull(dtReqdtls.Rows(ki)("PDC_DESC")), "", StrConv(dtReqdtls.Rows(ki)("PDC_DESC").ToString(), VbStrConv.ProperCase))) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;'>" & HtmlText(IIf(IsDBNull(dtReqdtls.Rows(ki)("PRN_QTY")), "", dtReqdtls.Rows(ki)("PRN_QTY").ToString())) & "</td>")
                                 ' Val reads only a leading number and accepts only '.' as the
                                 ' decimal separator. A null rate becomes "0" before formatting
                                 ' with decimalformate.
@@ -321,11 +321,11 @@ Partial Class InsAjaxRequest
                                 sb.AppendLine("      <td style='width:5%;text-align:right; padding-right: 2%;'>" & Format(Val(IIf(IsDBNull(dtReqdtls.Rows(ki)("SCN_DISCOUNTPER")), "0", dtReqdtls.Rows(ki)("SCN_DISCOUNTPER").ToString())), decimalformate) & "</td>")
                                 sb.AppendLine("      <td style='width:5%;text-align:right; padding-right: 2%;'>" & Format(Val(IIf(IsDBNull(dtReqdtls.Rows(ki)("NetAmnt")), "0", dtReqdtls.Rows(ki)("NetAmnt").ToString())), decimalformate) & "</td>")
                                 ' A null procedure status is shown as "0" rather than blank.
-                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("Status")), "0", dtReqdtls.Rows(ki)("Status").ToString()), VbStrConv.ProperCase)) & "</td>")
-                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("INS_APPDATE")), "", dtReqdtls.Rows(ki)("INS_APPDATE").ToString()), VbStrConv.ProperCase)) & "</td>")
-                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("approvalcode")), "", dtReqdtls.Rows(ki)("approvalcode").ToString()), VbStrConv.ProperCase)) & "</td>")
-                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("INS_EXPDATE")), "", dtReqdtls.Rows(ki)("INS_EXPDATE").ToString()), VbStrConv.ProperCase)) & "</td>")
-                                sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(IIf(IsDBNull(dtReqdtls.Rows(ki)("procremarks")), "", StrConv(dtReqdtls.Rows(ki)("procremarks").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("procremarks")), "", dtReqdtls.Rows(ki)("procremarks").ToString()), VbStrConv.ProperCase)) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlText(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("Status")), "0", dtReqdtls.Rows(ki)("Status").ToString()), VbStrConv.ProperCase)) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlText(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("INS_APPDATE")), "", dtReqdtls.Rows(ki)("INS_APPDATE").ToString()), VbStrConv.ProperCase)) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlText(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("approvalcode")), "", dtReqdtls.Rows(ki)("approvalcode").ToString()), VbStrConv.ProperCase)) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;text-align:left; padding-right: 2%;'>" & HtmlText(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("INS_EXPDATE")), "", dtReqdtls.Rows(ki)("INS_EXPDATE").ToString()), VbStrConv.ProperCase)) & "</td>")
+                                sb.AppendLine("      <td style='width:5%;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(IIf(IsDBNull(dtReqdtls.Rows(ki)("procremarks")), "", StrConv(dtReqdtls.Rows(ki)("procremarks").ToString(), VbStrConv.ProperCase))) & "'>" & HtmlText(StrConv(IIf(IsDBNull(dtReqdtls.Rows(ki)("procremarks")), "", dtReqdtls.Rows(ki)("procremarks").ToString()), VbStrConv.ProperCase)) & "</td>")
                                 ' Market limits the approval-file lookup and its links to the
                                 ' first procedure line of a request. Later lines get an empty cell
                                 ' so the column count stays the same.
@@ -353,7 +353,7 @@ Partial Class InsAjaxRequest
                                                 ' file path, goes through HTML encoding only; it is
                                                 ' not URL-encoded. The file name is also shown as
                                                 ' the icon's tooltip.
-                                                sb.AppendLine("<a id='_a_claim' runat='server' href='" & HtmlEncodeValue(weblink & "/" & source & dtInspreqlist.Rows(slm)("PatientNo") & "/ProcedureRequest/" & dt.Rows(kk)("IDC_FILEPATH")) & "' target='_blank'><img src='../img/attach_grey.png' title='" & HtmlEncodeValue(dt.Rows(kk)("IDC_FILEPATH")) & "' style='width:20px'></a>")
+                                                sb.AppendLine("<a id='_a_claim' runat='server' href='" & HtmlText(weblink & "/" & source & dtInspreqlist.Rows(slm)("PatientNo") & "/ProcedureRequest/" & dt.Rows(kk)("IDC_FILEPATH")) & "' target='_blank'><img src='../img/attach_grey.png' title='" & HtmlText(dt.Rows(kk)("IDC_FILEPATH")) & "' style='width:20px'></a>")
                                             End If
                                         Next
                                     End If
@@ -422,21 +422,21 @@ Partial Class InsAjaxRequest
                         sb.AppendLine("<tr>")
                         sb.AppendLine("<td>" & ApRow & "</td>")
                         If Not IsDBNull(AppRows("INS_POLICYNO")) Then
-                            sb.AppendLine("<td>" & HtmlEncodeValue(AppRows("INS_POLICYNO")) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(AppRows("INS_POLICYNO")) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
-                        sb.AppendLine("<td>" & HtmlEncodeValue(IIf(IsDBNull(AppRows("PatientNo")), "", AppRows("PatientNo"))) & "</td>")
+                        sb.AppendLine("<td>" & HtmlText(IIf(IsDBNull(AppRows("PatientNo")), "", AppRows("PatientNo"))) & "</td>")
                         sb.AppendLine("<td style='font-weight:bold;vertical-align:middle;text-overflow: ellipsis;max-width: 150px;' class='PInfoTd' valign='middle'>")
                         If IsDBNull(AppRows("PATIENTPHOTO")) Then
                             sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            sb.AppendLine("<img src='" & HtmlEncodeValue(HospSetObj.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(AppRows("PATIENTPHOTO")), "", AppRows("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            sb.AppendLine("<img src='" & HtmlText(HospSetObj.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(AppRows("PATIENTPHOTO")), "", AppRows("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
 
                         ' Dots are stripped from the salutation before one is appended, so "Mr."
                         ' and "Mr" both render as "Mr. Name".
-                        sb.AppendLine(HtmlEncodeValue(AppRows("SalDesc").ToString().Replace(".", "") & ". " & IIf(IsDBNull(AppRows("PatientName")), "", AppRows("PatientName"))))
+                        sb.AppendLine(HtmlText(AppRows("SalDesc").ToString().Replace(".", "") & ". " & IIf(IsDBNull(AppRows("PatientName")), "", AppRows("PatientName"))))
                         Dim VIPType = IIf(IsDBNull(AppRows("PType")), "", StrConv(AppRows("PType").ToString(), VbStrConv.ProperCase))
 
 
@@ -454,32 +454,32 @@ Partial Class InsAjaxRequest
                             age += "<span style='color:orangered;'>" & IIf(IsDBNull(AppRows("DayAge")), "", AppRows("DayAge")) & "</span>" & "D"
                         End If
                         If Not IsDBNull(AppRows("IPOP")) Then
-                            sb.AppendLine("<td>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("IPOP")), "", AppRows("IPOP")), VbStrConv.Uppercase)) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(StrConv(IIf(IsDBNull(AppRows("IPOP")), "", AppRows("IPOP")), VbStrConv.Uppercase)) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         sb.AppendLine("<td style='width:5px;'></td>")
                         If Not IsDBNull(AppRows("TPA_NAME")) Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("TPA_NAME")), "", AppRows("TPA_NAME")), VbStrConv.ProperCase)) & "'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("TPA_NAME")), "", AppRows("TPA_NAME")), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(IIf(IsDBNull(AppRows("TPA_NAME")), "", AppRows("TPA_NAME")), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(IIf(IsDBNull(AppRows("TPA_NAME")), "", AppRows("TPA_NAME")), VbStrConv.ProperCase)) & "</td>")
 
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         sb.AppendLine("<td style='width:5px;'></td>")
                         If Not IsDBNull(AppRows("INC_DESC")) Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("INC_DESC")), "", AppRows("INC_DESC")), VbStrConv.ProperCase)) & "'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("INC_DESC")), "", AppRows("INC_DESC")), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(IIf(IsDBNull(AppRows("INC_DESC")), "", AppRows("INC_DESC")), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(IIf(IsDBNull(AppRows("INC_DESC")), "", AppRows("INC_DESC")), VbStrConv.ProperCase)) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         If Not IsDBNull(AppRows("DOC_NAME")) Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("DOC_NAME")), "", AppRows("DOC_NAME")), VbStrConv.ProperCase)) & "'>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("DOC_NAME")), "", AppRows("DOC_NAME")), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(IIf(IsDBNull(AppRows("DOC_NAME")), "", AppRows("DOC_NAME")), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(IIf(IsDBNull(AppRows("DOC_NAME")), "", AppRows("DOC_NAME")), VbStrConv.ProperCase)) & "</td>")
 
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
                         If Not IsDBNull(AppRows("INS_DATE")) Then
-                            sb.AppendLine("<td>" & HtmlEncodeValue(StrConv(IIf(IsDBNull(AppRows("INS_DATE")), "", AppRows("INS_DATE")), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(StrConv(IIf(IsDBNull(AppRows("INS_DATE")), "", AppRows("INS_DATE")), VbStrConv.ProperCase)) & "</td>")
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
                         Tmp = ""
@@ -498,10 +498,10 @@ Partial Class InsAjaxRequest
                         End If
                         ' The row's patient number, request serial, INC_CLOSE code and TPA name
                         ' are carried as data attributes on an otherwise empty PLink cell.
-                        Tmp = "data-ptno='" & HtmlEncodeValue(IIf(IsDBNull(AppRows("PatientNo")), "", AppRows("PatientNo"))) & "' "
-                        Tmp += "data-Slno='" & HtmlEncodeValue(IIf(IsDBNull(AppRows("INC_SLNO")), "", AppRows("INC_SLNO"))) & "' "
-                        Tmp += "data-screen='" & HtmlEncodeValue(IIf(IsDBNull(AppRows("INC_CLOSE")), "", AppRows("INC_CLOSE"))) & "' "
-                        Tmp += "data-tpa='" & HtmlEncodeValue(IIf(IsDBNull(AppRows("TPA_NAME")), "", AppRows("TPA_NAME"))) & "' "
+                        Tmp = "data-ptno='" & HtmlText(IIf(IsDBNull(AppRows("PatientNo")), "", AppRows("PatientNo"))) & "' "
+                        Tmp += "data-Slno='" & HtmlText(IIf(IsDBNull(AppRows("INC_SLNO")), "", AppRows("INC_SLNO"))) & "' "
+                        Tmp += "data-screen='" & HtmlText(IIf(IsDBNull(AppRows("INC_CLOSE")), "", AppRows("INC_CLOSE"))) & "' "
+                        Tmp += "data-tpa='" & HtmlText(IIf(IsDBNull(AppRows("TPA_NAME")), "", AppRows("TPA_NAME"))) & "' "
                         sb.AppendLine("<td class='PLink' " & Tmp & " style='width:5px'></td>")
 
                         sb.AppendLine("<td>")
@@ -582,7 +582,7 @@ Partial Class InsAjaxRequest
                         ' The record link carries urlmenu plus a patient-ID search. Example:
                         ' urlmenu U and patient P1 give "U&Access=S&SearchBy=patient
                         ' id&SearchValue=P1", HTML-encoded for the attribute.
-                        sb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_PatientRecord' data-url='" & HtmlEncodeValue(urlmenu & "&Access=S&SearchBy=patient id&SearchValue=" & AppRows("PatientNo")) & "'/></td>")
+                        sb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_PatientRecord' data-url='" & HtmlText(urlmenu & "&Access=S&SearchBy=patient id&SearchValue=" & AppRows("PatientNo")) & "'/></td>")
                         ' The claim-form icon appears when sfilepath is not null, and the
                         ' approved-files icon when apprfilepath is not null. Both can show in the
                         ' same cell.
@@ -642,19 +642,19 @@ Partial Class InsAjaxRequest
                         sb.AppendLine("<tr>")
                         sb.AppendLine("<td>" & ApRow & "</td>")
                         If Not IsDBNull(AppRows("INS_POLICYNO")) Then
-                            sb.AppendLine("<td>" & HtmlEncodeValue(AppRows("INS_POLICYNO")) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(AppRows("INS_POLICYNO")) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
-                        sb.AppendLine("<td>" & HtmlEncodeValue(IIf(IsDBNull(AppRows("PatientNo")), "", AppRows("PatientNo"))) & "</td>")
+                        sb.AppendLine("<td>" & HtmlText(IIf(IsDBNull(AppRows("PatientNo")), "", AppRows("PatientNo"))) & "</td>")
                         sb.AppendLine("<td style='font-weight:bold;vertical-align:middle;text-overflow: ellipsis;max-width: 100px;' class='PInfoTd' valign='middle'>")
                         If IsDBNull(AppRows("PATIENTPHOTO")) Then
                             sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                         Else
-                            sb.AppendLine("<img src='" & HtmlEncodeValue(HospSetObj.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(AppRows("PATIENTPHOTO")), "", AppRows("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                            sb.AppendLine("<img src='" & HtmlText(HospSetObj.WebImagePath & "/PatientPhoto/" & IIf(IsDBNull(AppRows("PATIENTPHOTO")), "", AppRows("PATIENTPHOTO"))) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
 
-                        sb.AppendLine(HtmlEncodeValue(AppRows("SalDesc").ToString().Replace(".", "") & ". " & IIf(IsDBNull(AppRows("PatientName")), "", AppRows("PatientName"))))
+                        sb.AppendLine(HtmlText(AppRows("SalDesc").ToString().Replace(".", "") & ". " & IIf(IsDBNull(AppRows("PatientName")), "", AppRows("PatientName"))))
                         Dim VIPType = IIf(IsDBNull(AppRows("PType")), "", StrConv(AppRows("PType").ToString(), VbStrConv.ProperCase))
 
                         sb.AppendLine("</td>")
@@ -675,34 +675,34 @@ Partial Class InsAjaxRequest
                         If Not IsDBNull(AppRows("IPOP")) Then
                             ' StrConv receives the raw column here. The IsDBNull check just above
                             ' guarantees it is not null.
-                            sb.AppendLine("<td>" & HtmlEncodeValue(StrConv(AppRows("IPOP"), VbStrConv.Uppercase)) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(StrConv(AppRows("IPOP"), VbStrConv.Uppercase)) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         sb.AppendLine("<td style='width:5px' ></td>")
                         If Not IsDBNull(AppRows("TPA_NAME")) Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(StrConv(AppRows("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlEncodeValue(StrConv(AppRows("TPA_NAME"), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(AppRows("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(AppRows("TPA_NAME"), VbStrConv.ProperCase)) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
                         If Not IsDBNull(AppRows("INC_DESC")) Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(StrConv(AppRows("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlEncodeValue(StrConv(AppRows("INC_DESC"), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(AppRows("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(AppRows("INC_DESC"), VbStrConv.ProperCase)) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         If Not IsDBNull(AppRows("DOC_NAME")) Then
-                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlEncodeValue(StrConv(AppRows("DOC_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlEncodeValue(StrConv(AppRows("DOC_NAME"), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(AppRows("DOC_NAME"), VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(AppRows("DOC_NAME"), VbStrConv.ProperCase)) & "</td>")
                         Else
                             sb.AppendLine("<td></td>")
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
                         If Not IsDBNull(AppRows("INS_DATE")) Then
-                            sb.AppendLine("<td>" & HtmlEncodeValue(StrConv(AppRows("INS_DATE"), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(StrConv(AppRows("INS_DATE"), VbStrConv.ProperCase)) & "</td>")
                         End If
                         sb.AppendLine("<td style='width:5px'></td>")
                         If Not IsDBNull(AppRows("INS_SENDDATE")) Then
-                            sb.AppendLine("<td>" & HtmlEncodeValue(StrConv(AppRows("INS_SENDDATE"), VbStrConv.ProperCase)) & "</td>")
+                            sb.AppendLine("<td>" & HtmlText(StrConv(AppRows("INS_SENDDATE"), VbStrConv.ProperCase)) & "</td>")
                         Else
                             sb.AppendLine("<td style='width:5px'></td>")
                         End If
@@ -719,10 +719,10 @@ Partial Class InsAjaxRequest
                         Else
                             sb.AppendLine("<td style='width:5px'></td>")
                         End If
-                        Tmp = "data-ptno='" & HtmlEncodeValue(AppRows("PatientNo")) & "' "
-                        Tmp += "data-Slno='" & HtmlEncodeValue(AppRows("INC_SLNO")) & "' "
-                        Tmp += "data-screen='" & HtmlEncodeValue(AppRows("INC_CLOSE")) & "' "
-                        Tmp += "data-tpa='" & HtmlEncodeValue(AppRows("TPA_NAME")) & "' "
+                        Tmp = "data-ptno='" & HtmlText(AppRows("PatientNo")) & "' "
+                        Tmp += "data-Slno='" & HtmlText(AppRows("INC_SLNO")) & "' "
+                        Tmp += "data-screen='" & HtmlText(AppRows("INC_CLOSE")) & "' "
+                        Tmp += "data-tpa='" & HtmlText(AppRows("TPA_NAME")) & "' "
                         sb.AppendLine("<td class='PLink' " & Tmp & "style='width:5px'></td>")
                         Dim pendingpro As Integer = 0
                         Dim rejectedpro As Integer = 0
@@ -829,7 +829,7 @@ Partial Class InsAjaxRequest
                             End If
                         End If
                         sb.AppendLine("</td>")
-                        sb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_SentPatientRecord' data-url='" & HtmlEncodeValue(urlmenu & "&Access=S&SearchBy=patient id&SearchValue=" & AppRows("PatientNo")) & "'/></td>")
+                        sb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_SentPatientRecord' data-url='" & HtmlText(urlmenu & "&Access=S&SearchBy=patient id&SearchValue=" & AppRows("PatientNo")) & "'/></td>")
                         sb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(AppRows("sfilepath")), "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_SentPatientAttach' />") & "" & IIf(IsDBNull(AppRows("apprfilepath")), "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
                         sb.AppendLine("</tr>")
                     Next
@@ -939,13 +939,5 @@ Partial Class InsAjaxRequest
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
-
-    ''' <summary>
-    ''' Convert.ToString turns both Nothing and DBNull into "" before encoding. Callers can
-    ''' therefore pass raw column values without null checks.
-    ''' </summary>
-    Private Shared Function HtmlEncodeValue(value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 
 End Class

@@ -14,14 +14,6 @@ Partial Public Class InsAjaxRequest
 
 #Region "Re-Imbursement"
     ''' <summary>
-    ''' Concatenating with "" turns Nothing or DBNull into an empty string before encoding, so a
-    ''' null column gives an empty cell instead of an exception. Encoding keeps '&lt;' or '&amp;' in
-    ''' data values from breaking the table markup.
-    ''' </summary>
-    Private Shared Function HtmlCell(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode("" & value)
-    End Function
-    ''' <summary>
     ''' Writes a reimbursement table for the fdte..tdte range straight to the response. Both dates
     ''' are expected as dd/MM/yyyy. The whole HTML is built first and written once at the end, so a
     ''' failure at any step writes nothing and only logs.
@@ -79,14 +71,14 @@ Partial Public Class InsAjaxRequest
                 sno = sno + 1
                 str.AppendLine("<tr>")
                 str.AppendLine("<td>" & sno & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RI_NO")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("pt_no")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("ptc_ptname")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billno")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billdate")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_RECVDDATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DUEDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RI_NO")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("pt_no")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("ptc_ptname")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billno")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billdate")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_RECVDDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DUEDATE")) & "</td>")
                 str.AppendLine("</tr>")
             Next
             ' When the query returns no rows, a single message row replaces the data rows, so the
@@ -159,14 +151,14 @@ Partial Public Class InsAjaxRequest
                 sno = sno + 1
                 str.AppendLine("<tr>")
                 str.AppendLine("<td>" & sno & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RI_NO")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("pt_no")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("ptc_ptname")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billno")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billdate")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_RECVDDATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DUEDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RI_NO")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("pt_no")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("ptc_ptname")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billno")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billdate")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_RECVDDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DUEDATE")) & "</td>")
                 str.AppendLine("</tr>")
             Next
             If sno = 0 Then
@@ -235,14 +227,14 @@ Partial Public Class InsAjaxRequest
                 sno = sno + 1
                 str.AppendLine("<tr>")
                 str.AppendLine("<td>" & sno & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RI_NO")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("pt_no")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("ptc_ptname")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billno")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billdate")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_RECVDDATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DUEDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RI_NO")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("pt_no")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("ptc_ptname")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billno")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billdate")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_RECVDDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DUEDATE")) & "</td>")
                 str.AppendLine("</tr>")
             Next
             If sno = 0 Then
@@ -311,14 +303,14 @@ Partial Public Class InsAjaxRequest
                 sno = sno + 1
                 str.AppendLine("<tr>")
                 str.AppendLine("<td>" & sno & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RI_NO")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("pt_no")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("ptc_ptname")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billno")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("billdate")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_RECVDDATE")) & "</td>")
-                str.AppendLine("<td>" & HtmlCell(dr("RID_DUEDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RI_NO")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("pt_no")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("ptc_ptname")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billno")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("billdate")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_RECVDDATE")) & "</td>")
+                str.AppendLine("<td>" & HtmlText(dr("RID_DUEDATE")) & "</td>")
                 str.AppendLine("</tr>")
             Next
             If sno = 0 Then

@@ -255,9 +255,9 @@ Partial Public Class InsAjaxRequest
             End If
             For Each tpa As DataRow In dt1.Rows
                 If Topup = "N" Then
-                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPAName('" & JsArg(tpa("TPACode")) & "','" & JsArg(tpa("TPAName")) & "','" & JsArg(tpa("SCHEME")) & "','" & JsArg(tpa("TPASchemeCode")) & "');" & """" & ">" & HighlightWord(tpa("TPAName").ToString, sWord) & "</a></li>")
+                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPAName('" & JsArg(tpa("TPACode")) & "','" & JsArg(tpa("TPAName")) & "','" & JsArg(tpa("SCHEME")) & "','" & JsArg(tpa("TPASchemeCode")) & "');" & """" & ">" & HighlightMatch(tpa("TPAName").ToString, sWord) & "</a></li>")
                 ElseIf Topup = "Y" Then
-                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPANametop('" & JsArg(tpa("TPACode")) & "','" & JsArg(tpa("TPAName")) & "','" & JsArg(tpa("SCHEME")) & "','" & JsArg(tpa("TPASchemeCode")) & "');" & """" & ">" & HighlightWord(tpa("TPAName").ToString, sWord) & "</a></li>")
+                    sbData.AppendLine("<li><a href=" & """" & "javascript:InsertTPANametop('" & JsArg(tpa("TPACode")) & "','" & JsArg(tpa("TPAName")) & "','" & JsArg(tpa("SCHEME")) & "','" & JsArg(tpa("TPASchemeCode")) & "');" & """" & ">" & HighlightMatch(tpa("TPAName").ToString, sWord) & "</a></li>")
                 End If
             Next
             If dt1.Rows.Count > 0 Then
