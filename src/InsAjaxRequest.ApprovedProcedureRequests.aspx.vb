@@ -220,10 +220,9 @@ Partial Public Class InsAjaxRequest
             Response.Write(strHTML.ToString())
 
         Catch ex As Exception
-            Dim ObjError As New GenFunction
             ' The exception is not rethrown. The log entry names this method and the raw request
             ' URL so the failing call can be traced.
-            ObjError.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            objgen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub

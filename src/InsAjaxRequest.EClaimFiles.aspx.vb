@@ -290,8 +290,7 @@ Partial Class InsAjaxRequest
 
             Response.Write(sb.ToString())
         Catch ex As Exception
-            Dim genFn As New GenFunction
-            genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex)
+            genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex)
         End Try
     End Sub
     ''' <summary>

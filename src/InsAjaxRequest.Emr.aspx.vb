@@ -110,11 +110,9 @@ Partial Public Class InsAjaxRequest
             Response.Write(sbPatientInfo.ToString)
 
         Catch ex As Exception
-            Dim objLogFunction As New GenFunction
-
             ' The exception is not rethrown, so the caller gets an empty response. The log keeps
             ' the method name and the raw request URL.
-            objLogFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
 

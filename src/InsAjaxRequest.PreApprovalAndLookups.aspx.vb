@@ -139,8 +139,7 @@ Partial Public Class InsAjaxRequest
                     ' iRowCount stays 0 in this method, so every row takes the attachment branch
                     ' and runs both lookups below.
                     If iRowCount = 0 Then
-                        Dim oInsData As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
-                        Dim oWebData As DataTable = oInsData.Getweblink()
+                        Dim oWebData As DataTable = oIns.Getweblink()
                         Dim dtphoto As New DataTable
                         Dim url As String
                         ' The check throws when the first column is DBNull, and the catch below
@@ -152,7 +151,7 @@ Partial Public Class InsAjaxRequest
                         url = oWebData.Rows(0)(0).ToString()
                         ' CStr on a DBNull slno throws, which also ends the whole response through
                         ' the catch.
-                        dtphoto = oInsData.GetApproveFile_detl(Trim(CStr(dt.Rows(i).Item("slno"))), dtFrom, dtTo, "Preapproval")
+                        dtphoto = oIns.GetApproveFile_detl(Trim(CStr(dt.Rows(i).Item("slno"))), dtFrom, dtTo, "Preapproval")
                         sBuilder.AppendLine("<td style='width:5%;'>")
                         If dtphoto.Rows.Count > 0 Then
 
@@ -240,7 +239,6 @@ Partial Public Class InsAjaxRequest
             sBuilder.AppendLine(" </div>")
             Response.Write(sBuilder.ToString())
         Catch ex As Exception
-            oFunction = New GenFunction
             oFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
@@ -288,7 +286,6 @@ Partial Public Class InsAjaxRequest
             sBuilder.AppendLine(" </div>")
             Response.Write(sBuilder.ToString())
         Catch ex As Exception
-            oFunction = New GenFunction
             oFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub

@@ -393,10 +393,9 @@ Partial Public Class InsAjaxRequest
             ' above means no partial markup reaches the response.
             Response.Write(strbulder.ToString())
         Catch ex As Exception
-            Dim objEx = New GenFunction
             ' The log entry records the method name, the exception message and the raw request
             ' URL, and nothing is written to the response.
-            objEx.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 End Class

@@ -700,10 +700,9 @@ Partial Public Class InsAjaxRequest
             ' writes nothing at all.
             Response.Write(_sbAppointment.ToString)
         Catch ex As Exception
-            Dim _GenFun1 As New GenFunction
             ' The log line records the method name, the exception message and the raw request URL,
             ' with the exception object passed alongside.
-            _GenFun1.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _GenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

@@ -552,10 +552,9 @@ Partial Class InsAjaxRequest
             ' above writes nothing from this method rather than half a table.
             Response.Write(strHtml.ToString())
         Catch ex As Exception
-            Dim fn1 As New GenFunction
             ' The exception is logged with the method name and the request's raw URL and is not
             ' rethrown, so the request completes without this method's output.
-            fn1.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            fn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
     

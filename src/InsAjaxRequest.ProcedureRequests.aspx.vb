@@ -58,9 +58,8 @@ Partial Class InsAjaxRequest
 
         Try
             HospSetObj = SetBlobj.GetHospitalSettings()
-            Dim web As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
             Dim dtweb As Data.DataTable
-            dtweb = web.Getweblink()
+            dtweb = InsuranceBLLobj.Getweblink()
             ' A null weblink stops the whole page, since every approval-file link is built on it.
             ' A table with no rows also throws at Rows(0). Either way the catch below logs the
             ' error and nothing is written.
@@ -330,7 +329,7 @@ Partial Class InsAjaxRequest
                                 ' first procedure line of a request. Later lines get an empty cell
                                 ' so the column count stays the same.
                                 If Market = 0 Then
-                                    dt = web.GetApproveFile_detl(dtInspreqlist.Rows(slm)("inc_slno"), FromdateUn, ToDateUn, "")
+                                    dt = InsuranceBLLobj.GetApproveFile_detl(dtInspreqlist.Rows(slm)("inc_slno"), FromdateUn, ToDateUn, "")
                                     sb.AppendLine("<td style='width:5%;'>")
                                     If dt.Rows.Count > 0 Then
                                         For kk As Integer = 0 To dt.Rows.Count - 1
@@ -935,8 +934,7 @@ Partial Class InsAjaxRequest
         Catch ex As Exception
             ' The exception is logged with the method name, message and raw URL, and is not
             ' rethrown. The caller receives an empty body rather than an error.
-            Dim objGen = New GenFunction()
-            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

@@ -460,10 +460,9 @@ Partial Public Class InsAjaxRequest
             Response.Write(strBuilder.ToString())
 
         Catch ex As Exception
-            Dim genLog As New GenFunction
             ' The exception is logged with the method name, message and raw request URL, and then
             ' swallowed, so the caller gets an empty response rather than an error.
-            genLog.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            gen.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

@@ -409,10 +409,9 @@ Partial Class InsAjaxRequest
             ' exception part-way through writes no partial table.
             Response.Write(sb.ToString())
         Catch ex As Exception
-            Dim objCom As New GenFunction()
             ' The exception is logged and swallowed, so on failure the response body from this
             ' method stays empty rather than carrying an error.
-            objCom.AddToLogFile(("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: ") + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGenFun.AddToLogFile(("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: ") + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

@@ -485,9 +485,8 @@ Partial Class InsAjaxRequest
                     htmlSb.AppendLine("<td style='width:5px'><img title='View Patient Record' src='../img/view.png' style='width:20px;' id='img_PatientRecord' data-url='" & HttpUtility.HtmlEncode(strMenuUrl & "&Access=S&SearchBy=patient id&SearchValue=" & rRow("PatientNo")) & "'/></td>")
 
 
-                    Dim insb As New InsuranceBLL
                     ' Getweblink is called again for every row rendered.
-                    Dim dwebdt As DataTable = insb.Getweblink()
+                    Dim dwebdt As DataTable = Insbll.Getweblink()
 
                     ' A null first cell throws and aborts the whole dashboard through the outer
                     ' Catch. An empty result table has the same effect, because Rows(0) throws.
@@ -807,8 +806,7 @@ Partial Class InsAjaxRequest
 
                     ' Per-row lookup with the same failure rule as the pending section: a null or
                     ' missing value aborts the whole response.
-                    Dim insb As New InsuranceBLL
-                    Dim dwebdt As DataTable = insb.Getweblink()
+                    Dim dwebdt As DataTable = Insbll.Getweblink()
 
                     If IsDBNull(dwebdt.Rows(0).Item(0)) = True Then
                         Throw New Exception("Field HOC_WEB_IMAGEPATH in hospital table is empty")
@@ -940,10 +938,9 @@ Partial Class InsAjaxRequest
             Response.Write(htmlSb.ToString)
 
         Catch ex As Exception
-            Dim Getgen As New GenFunction
             ' The log records the method name, the message and the raw request URL, including any
             ' query string filters.
-            Getgen.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            getGenFun.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub

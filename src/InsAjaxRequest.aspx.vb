@@ -169,8 +169,7 @@ Partial Public Class InsAjaxRequest
                 End Select
 
             Catch ex As Exception
-                Dim myGenFun1 As GenFunction = New GenFunction
-                myGenFun1.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
+                myGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
             End Try
         Else
             Response.Write("Session Expired.")
