@@ -46,17 +46,9 @@ Partial Public Class InsAjaxRequest
     Private Sub INS_ApprovedProRequests(fromDate As String, todate As String, Optional Status As String = "All", Optional Insurance As String = "All", Optional tpa As String = "All")
 
         Dim objgen As New GenFunction
-        Dim ApntmntBll As New AppointmentBLL
-        Dim OutBll As New OutPatientBLL
         Dim InsBll As New InsuranceBLL
-        Dim PatDt As New System.Data.DataTable
         Dim strHTML As New StringBuilder()
         Dim dr As DataRow
-        Dim HosBll As New SettingsBLL
-        Dim HosDto As New HospitalSettingsDto
-        Dim InvBll As New InvestigationBLL
-        Dim rfBll As New ReferenceBLL
-        Dim Docbll As New DoctorBLL
         Dim Age As String
         Dim Rowcolr As String = ""
         Dim ProCnt As Integer = 0

@@ -142,8 +142,6 @@ Partial Public Class InsAjaxRequest
             Dim _index As Integer = 0
             oInsuranceBLL = New InsuranceBLL
 
-            Dim _sync As New Object
-
             dt1 = oInsuranceBLL.GetNSDiagnosisList(Docode, Vsc_slno, Pattype, IpNo, Ptno)
             sbDiagnosisList.AppendLine("<table width='100%' border='0' cellspacing='0' cellpadding='0' class='CommonTable' id='tbldiagnosisList'>  ")
             sbDiagnosisList.AppendLine("    <thead>")

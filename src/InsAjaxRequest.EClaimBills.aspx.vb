@@ -24,15 +24,12 @@ Partial Public Class InsAjaxRequest
     Private Sub EC_HoldedResubmittedBills(ByVal fdte As String, ByVal tdte As String, Optional ByVal company As String = "", Optional ByVal tpa As String = "")
         Dim oGenFunction As New GenFunction
         Try
-            Dim dtSearchResult As New DataTable()
             Dim dtResubmissn As New DataTable()
             Dim oInsuranceBLL As New InsuranceBLL
             Dim body_int As New System.Text.StringBuilder
             Dim p_date As DateTime
             Dim row As DataRow
             Dim intrw As Int32 = 0
-            Dim objIn As New Object()
-            Dim daydiff As Double
             Dim DOB As DateTime
 
             ' A missing or unparsable from date falls back to today.
@@ -114,15 +111,12 @@ Partial Public Class InsAjaxRequest
     Private Sub INS_GetClaimBills(ByVal fdte As String, ByVal tdte As String)
         Dim oGenFunction As New GenFunction
         Try
-            Dim dtSearchResult As New DataTable()
             Dim dtSub As New DataTable()
             Dim oInsuranceBLL As New InsuranceBLL
             Dim body_int As New System.Text.StringBuilder
             Dim p_date As DateTime
             Dim row As DataRow
             Dim intrw As Int32 = 0
-            Dim objIn As New Object()
-            Dim daydiff As Double
             Dim DOB As DateTime
 
             If oGenFunction.ConvertToDate(fdte, p_date, "dd/MM/yyyy") = False Then
@@ -216,18 +210,9 @@ Partial Public Class InsAjaxRequest
     Private Sub INS_GetClaimFiles(ByVal fdte As String, ByVal tdte As String)
         Dim oGenFunction As New GenFunction
         Dim body_int As New System.Text.StringBuilder
-        Dim sdate As String = ""
-        Dim oSettingsBLL As New SettingsBLL
-        Dim oHospitalSettingsDto As New HospitalSettingsDto
-        Dim oReferenceBLL As New ReferenceBLL
         Dim intrw As Integer = 0
         Dim p_datef As DateTime
         Dim Filedate As DateTime
-        Dim oAppointmentBLL As New AppointmentBLL
-        Dim oDoctorBLL As New DoctorBLL
-        Dim oInvestigationBLL As New InvestigationBLL
-        Dim sFilename As String
-        Dim oOutPatientBLL As New OutPatientBLL
         Dim oInsuranceBLL As New InsuranceBLL
         Dim dtFiles As New DataTable()
         Try

@@ -38,7 +38,6 @@ Partial Class InsAjaxRequest
             Dim FromDate As Date
             Dim ToDate As Date
             Dim count As Integer = 0
-            Dim refval As New Object
             Dim dtFD As String
             ' The from-date must be settled before the to-date, because the to-date's fallback
             ' copies it.
@@ -138,7 +137,6 @@ Partial Class InsAjaxRequest
             Dim FromDate As Date
             Dim ToDate As Date
             Dim count As Integer = 0
-            Dim refval As New Object
             Dim dtFD As String
             If genfun.ConvertToDate(fdte, FromDate, "dd/MM/yyyy") = False Then
                 FromDate = Date.Today
@@ -215,22 +213,13 @@ Partial Class InsAjaxRequest
 
         Dim genfun As New GenFunction
         Dim InsuDB As New InsuranceBLL
-        Dim objOPBLL As New OutPatientBLL
-        Dim objAppntBLL As New AppointmentBLL
         Dim tabDoctorTab As New DataTable
         Dim sb As New StringBuilder
-        Dim sFilter As String = ""
         Dim count As Integer = 0
-        Dim ObjSettings As New SettingsBLL
-        Dim objHosp As New HospitalSettingsDto
-        Dim objRefBLL As New ReferenceBLL
-        Dim objInvBLL As New InvestigationBLL
-        Dim objBLLDoctor As New DoctorBLL
 
 
         Try
 
-            Dim dt As New DataTable
             Dim dt1 As New DataTable
             Dim FDate As Date
             Dim TDate As Date
@@ -359,14 +348,12 @@ Partial Class InsAjaxRequest
 
         Dim genfun As New GenFunction
         Try
-            Dim dt As New DataTable
             Dim dt1 As New DataTable
             Dim InsuDB As New InsuranceBLL
             Dim sb As New StringBuilder
             Dim FromDate As Date
             Dim ToDate As Date
             Dim count As Integer = 0
-            Dim refval As New Object
             Dim dtFD As String
             If genfun.ConvertToDate(fdte, FromDate, "dd/MM/yyyy") = False Then
                 FromDate = Date.Today

@@ -28,18 +28,13 @@ Partial Public Class InsAjaxRequest
         Dim objGen As New GenFunction
         Dim objSetBll As New SettingsBLL
         Dim hospitalBll As HospitalSettingsDto
-        Dim objRef As New ReferenceBLL
-        Dim invBll As New InvestigationBLL
         Dim insBll As New InsuranceBLL
-        Dim opbBll As New OutPatientBLL
         Dim strbulder As New StringBuilder
         Dim FDate As DateTime
         Dim TDate As DateTime
         Dim i As Integer = 0
         Dim gender As String
         Dim class2 As String = ""
-        Dim appbll As New AppointmentBLL
-        Dim docbll As New DoctorBLL
         Dim dt As New DataTable
         Try
             hospitalBll = objSetBll.GetHospitalSettings()
@@ -315,9 +310,7 @@ Partial Public Class InsAjaxRequest
                         strbulder.AppendLine("<td style='width:5px'></td>")
                         strbulder.AppendLine("<td style='width:5px'></td>")
                     End If
-                    Dim PolicyName As String = StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase).ToString
                     strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "</td>")
-                    PolicyName = StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase).ToString
                     strbulder.AppendLine("<td style='width:5px'></td>")
                     class2 = ""
                     Dim PolicyNoDta As String = StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase).ToString
@@ -387,8 +380,6 @@ Partial Public Class InsAjaxRequest
                 strbulder.AppendLine("    </div>")
             End If
             strbulder.AppendLine(" </div>")
-            ' The finished builder is kept in _strbulder as well as written out.
-            _strbulder = strbulder
             ' The HTML is written once, only after both sections are built. An exception anywhere
             ' above means no partial markup reaches the response.
             Response.Write(strbulder.ToString())

@@ -30,12 +30,7 @@ Partial Public Class InsAjaxRequest
         Dim _objHospset As HospitalSettingsDto
         Dim _objSettingBll As SettingsBLL
         Dim _inscBLL As New InsuranceBLL
-        Dim _objInvBLL As InvestigationBLL
-        Dim _OutPatientBLL As New OutPatientBLL
-        Dim _AppointBLL As New AppointmentBLL
         Dim dtViewOption As New DataTable
-        Dim _objRefBLL As ReferenceBLL
-        Dim _objDocBLL As DoctorBLL
         Dim _sbAppointment As New StringBuilder
         Dim _dtFDate, _dtTDate As DateTime
         Dim PatLink As String = ""
@@ -43,9 +38,6 @@ Partial Public Class InsAjaxRequest
 
         _objSettingBll = New SettingsBLL
         _objHospset = New HospitalSettingsDto
-        _objRefBLL = New ReferenceBLL
-        _objInvBLL = New InvestigationBLL
-        _objDocBLL = New DoctorBLL
 
         ' FormatDecimal is the Format pattern used for every amount cell in both tables.
         Dim FormatDecimal As String = _inscBLL.FormatDecimal()
@@ -599,8 +591,6 @@ Partial Public Class InsAjaxRequest
             'Ending Of Pre-Request Lists
             Dim TotRequestCount As Integer = 0
             Dim j As Integer
-            Dim FilterCase As String = ""
-            Dim dtSummaryDet As New DataTable
 
             ' The summary panel follows both tables and is written whatever FilterBy is.
             _sbAppointment.AppendLine("         <div id='DivRightSummary' class='LGShadow Clsdisplay'  >                  ")
@@ -694,8 +684,6 @@ Partial Public Class InsAjaxRequest
 
             _sbAppointment.AppendLine("     </div>")
             _sbAppointment.AppendLine(" </div> ")
-            ' The markup is kept in _strbulder as well as being written to the response.
-            _strbulder = _sbAppointment
             ' Writing happens only after the whole fragment is built, so a failure anywhere above
             ' writes nothing at all.
             Response.Write(_sbAppointment.ToString)

@@ -29,27 +29,15 @@ Partial Class InsAjaxRequest
     Private Sub INS_DashBoardPSRequestPRO(ByVal fromDate As String, ByVal todate As String, Optional ByVal Status As String = "All", Optional ByVal TPA As String = "", Optional ByVal Insurance As String = "", Optional ByVal ppage As String = "", Optional ByVal ptno As String = "", Optional ByVal FilterBy As String = "ALL")
         Dim fn As New GenFunction
         Dim strNo As Integer = 0
-        Dim noAccess As Boolean
         Dim bllIns As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
-        Dim bllOp As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
-        Dim bllappoint As New Cylaza.Mediware.CAS.Domain.AppointmentBLL
         Dim fDate, tDate As Date
-        Dim rowOP As DataRow, row1 As DataRow
-        Dim tblOP As New DataTable
+        Dim row1 As DataRow
         Dim tblITM As DataTable
         Dim strHtml As New StringBuilder
         Dim bllSettings As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim HospitalDto As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim tblReq As DataTable
-        Dim bllReference As New Cylaza.Mediware.CAS.Domain.ReferenceBLL
-        Dim bllInvestigation As New Cylaza.Mediware.CAS.Domain.InvestigationBLL
-        Dim bllDoctor As New Cylaza.Mediware.CAS.Domain.DoctorBLL
         Dim bllMenu As New Cylaza.Mediware.CAS.Domain.MenuBLL
-        Dim rowReq As DataRow
-        Dim intDivWidth As Integer = 0
-        Dim intClass As Integer = 0
-        Dim intCls As Integer = 0
-        Dim UrlAdd As String = ""
         Dim subMenuId, moduleId, mainMenuId, menuUrl As Object
         Dim tblUrl As DataTable
         Dim strurl As String

@@ -23,31 +23,18 @@ Partial Class InsAjaxRequest
 
         Dim genFn As New GenFunction
         Dim InsuranceBLLobj As New InsuranceBLL
-        Dim OPObj As New OutPatientBLL
-        Dim APObj As New AppointmentBLL
         Dim dtAppointments As New DataTable
         Dim sb As New StringBuilder()
 
         Dim FromdateUn As New Date
         Dim ToDateUn As New Date
-        Dim Slno As String
-        Dim SlnoNo As Integer = 0
-        Dim ScreenScreen As String
         Dim Tmp As String = ""
         Dim SetBlobj As SettingsBLL
         Dim HospSetObj As HospitalSettingsDto
-        Dim ReferenceBL As ReferenceBLL
-        Dim InvestigationBLLobj As InvestigationBLL
-        Dim DoctorBLLobj As DoctorBLL
         Dim MenuBLLobj As MenuBLL
         Dim PatientBLLobj As PatientBLL
-        SlnoNo = 0
-        ScreenScreen = ""
         SetBlobj = New SettingsBLL
         HospSetObj = New HospitalSettingsDto
-        ReferenceBL = New ReferenceBLL
-        InvestigationBLLobj = New InvestigationBLL
-        DoctorBLLobj = New DoctorBLL
         MenuBLLobj = New MenuBLL
         PatientBLLobj = New PatientBLL
         ' Empty input and the literal text "undefined" both count as no filter. This also
@@ -67,10 +54,6 @@ Partial Class InsAjaxRequest
                 Throw New Exception("Field HOC_WEB_IMAGEPATH in hospital table is empty")
             End If
             Dim weblink As String = dtweb.Rows(0)(0).ToString()
-            Dim dtAppAppointments As New DataTable
-            Dim dtAppPromos As New DataTable
-            Dim dtAppReminder As New DataTable
-            Dim screen As String = ""
             If fromDate = "" Then
                 FromdateUn = Date.Today
                 Dim getinsperiodrange As Data.DataTable
@@ -845,9 +828,6 @@ Partial Class InsAjaxRequest
                 End If
                 sb.AppendLine(" </div>")
                 Dim TotalCount As Integer = 0
-                Dim DocCount As Integer = 0
-                Dim DocName As String = ""
-                Dim doctorAttendList As New DataTable
                 Dim DoctorCount As Integer = 0
 
                 sb.AppendLine("         <div id='DivRightSummary' class='LGShadow' >                  ")

@@ -16,9 +16,7 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub INS_Reimbursment(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal pt_no As String = "", Optional ByVal pt_name As String = "", Optional ByVal bill_no As String = "", Optional ByVal bill_type As String = "", Optional ByVal Status As String = "All", Optional ByVal FilterBy As String = "ALL")
         Dim strBuilder As New StringBuilder
-        Dim objPatBLL As New PatientBLL()
         Dim objInsBLL As New InsuranceBLL()
-        Dim objAdvanceBLL As New OPAdvanceBLL()
         Dim objPatientBll As New PatientBLL()
         Dim objSetBll As New SettingsBLL()
         Dim HospitalSettingsDto As New HospitalSettingsDto
@@ -60,7 +58,6 @@ Partial Public Class InsAjaxRequest
 
 
         If pt_no.Trim.Length > 0 Then
-            Dim objPatientBll1 As New PatientBLL
             ' The patient number is normalised through PatientNumberConvert before the query. It
             ' is then written back to the text box, so the user sees the form that was searched.
             ' The JavaScript encoding keeps quotes in the value from breaking the script.
@@ -116,7 +113,6 @@ Partial Public Class InsAjaxRequest
         End If
 
         Dim typ As String = "SEL"
-        Dim CashType As String = "N"
         dtBills = New DataTable
 
         ' The bill number is passed as empty here, so this table holds every bill in the date
@@ -405,11 +401,8 @@ Partial Public Class InsAjaxRequest
 
             End If
             strBuilder.AppendLine(" </div>")
-            Dim dtSubmitAtt As DataTable
             Dim intTotalRequest As Integer = 0
-            Dim strSelectCommand As String = ""
             Dim intCount As Integer
-            dtSubmitAtt = New DataTable
 
             strBuilder.AppendLine("         <div id='DivRightSummary' class='LGShadow Clsdisplay'  >                  ")
             strBuilder.AppendLine("         <div id='DivSummaryCap'><img id='imgSummExpand' src='../img/Hide.png' alt='' style='top: 200px;position: absolute;left: -3px;'/></div>                  ")
@@ -451,9 +444,6 @@ Partial Public Class InsAjaxRequest
 
             strBuilder.AppendLine("     </div>")
             strBuilder.AppendLine(" </div> ")
-
-            ' The built HTML is also kept in the page-level field _strbulder.
-            _strbulder = strBuilder
 
             ' The HTML is written only after the whole page is built. An exception at any earlier
             ' step leaves the response empty, and the error is only logged.

@@ -20,17 +20,14 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub ReimbursementStatus(ByVal fdte As String, ByVal tdte As String)
         Dim g As New GenFunction
-        Dim dt As New DataTable
         Dim dtt As New DataTable
         Dim obj As New InsuranceBLL
         Dim str As New StringBuilder
-        Dim saveddate As Object = Nothing
         Dim reqDate As New DateTime(0001, 1, 1)
         Dim tReqDate As New DateTime(0001, 1, 1)
         Dim sno As Integer = 0
 
         Try
-            saveddate = New Object()
             ' An unparsable from-date falls back to today. An unparsable to-date then falls back
             ' to the from-date, so a missing tdte gives a single-day range.
             If g.ConvertToDate(fdte, reqDate, "dd/MM/yyyy") = False Then
@@ -107,17 +104,14 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub ReimbursementStatus1(ByVal fdte As String, ByVal tdte As String)
         Dim g As New GenFunction
-        Dim dt As New DataTable
         Dim dtt As New DataTable
         Dim obj As New InsuranceBLL
         Dim str As New StringBuilder
-        Dim saveddate As Object = Nothing
         Dim reqDate As New DateTime(0001, 1, 1)
         Dim tReqDate As New DateTime(0001, 1, 1)
         Dim sno As Integer = 0
 
         Try
-            saveddate = New Object()
             If g.ConvertToDate(fdte, reqDate, "dd/MM/yyyy") = False Then
                 reqDate = Date.Today
             End If
@@ -183,17 +177,14 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub ReimbursementStatus2(ByVal fdte As String, ByVal tdte As String)
         Dim g As New GenFunction
-        Dim dt As New DataTable
         Dim dtt As New DataTable
         Dim obj As New InsuranceBLL
         Dim str As New StringBuilder
-        Dim saveddate As Object = Nothing
         Dim reqDate As New DateTime(0001, 1, 1)
         Dim tReqDate As New DateTime(0001, 1, 1)
         Dim sno As Integer = 0
 
         Try
-            saveddate = New Object()
             If g.ConvertToDate(fdte, reqDate, "dd/MM/yyyy") = False Then
                 reqDate = Date.Today
             End If
@@ -259,17 +250,14 @@ Partial Public Class InsAjaxRequest
     ''' </summary>
     Private Sub ReimbursementStatus3(ByVal fdte As String, ByVal tdte As String)
         Dim g As New GenFunction
-        Dim dt As New DataTable
         Dim dtt As New DataTable
         Dim obj As New InsuranceBLL
         Dim str As New StringBuilder
-        Dim saveddate As Object = Nothing
         Dim reqDate As New DateTime(0001, 1, 1)
         Dim tReqDate As New DateTime(0001, 1, 1)
         Dim sno As Integer = 0
 
         Try
-            saveddate = New Object()
             If g.ConvertToDate(fdte, reqDate, "dd/MM/yyyy") = False Then
                 reqDate = Date.Today
             End If

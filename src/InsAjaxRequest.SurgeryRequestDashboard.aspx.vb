@@ -20,15 +20,10 @@ Partial Class InsAjaxRequest
     ''' by status, TPA, insurer and date range.
     ''' </summary>
     Private Sub INS_DashBoardPSRequestSUR(Optional ByVal Status As String = "All", Optional ByVal TPA As String = "", Optional ByVal Insurance As String = "", Optional ByVal Doctor As String = "", Optional ByVal fromDate As String = "", Optional ByVal todate As String = "", Optional ByVal FilterBy As String = "ALL")
-        Dim objOPBLL As New OutPatientBLL()
-        Dim objApptBLL As New AppointmentBLL()
         Dim objSettingBLL As SettingsBLL
         Dim objHosp As HospitalSettingsDto
         Dim objInsBLL As New InsuranceBLL()
         Dim objGenFun As New GenFunction()
-        Dim objRefBLL As ReferenceBLL
-        Dim objInvBLL As InvestigationBLL
-        Dim objDocDBL As DoctorBLL
         Dim dtSelectedDate As Date
         Dim objMenu As MenuBLL
         Dim dtServiceDate As Date
@@ -40,15 +35,11 @@ Partial Class InsAjaxRequest
         Dim ActionParam As String = ""
         iCount = 0
         objSettingBLL = New SettingsBLL
-        objRefBLL = New ReferenceBLL
-        objInvBLL = New InvestigationBLL
-        objDocDBL = New DoctorBLL
         objMenu = New MenuBLL
         Try
             objHosp = objSettingBLL.GetHospitalSettings()
             Dim drPending As DataRow
             Dim sRedirectURL As String
-            Dim sSubModule As Object
             Dim sModule As Object
             Dim sNSubmenu As Object
             Dim sMainMenu As Object
@@ -69,7 +60,6 @@ Partial Class InsAjaxRequest
                 dtServiceDate = dtSelectedDate
             End If
             Dim dtTable As DataTable = New DataTable
-            Dim dr As DataRow
             ' Menu columns that are null become empty strings, so the URL parts concatenate
             ' without null values.
             dtTable = objMenu.GetMenuFromUniqId("PATIENT_SEARCH")

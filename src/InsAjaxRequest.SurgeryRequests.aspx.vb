@@ -28,15 +28,10 @@ Partial Class InsAjaxRequest
                               Optional FilterBy As String = "ALL", Optional ByVal ptno As String = "")
         Dim getGenFun As New GenFunction
         Dim Insbll As New InsuranceBLL
-        Dim OPDBll As New OutPatientBLL
         Dim dtSurgeryReq As New DataTable()
         Dim dtTemp As New DataTable()
-        Dim objnurBLL As New AppointmentBLL()
         Dim objSettingsBLL As New SettingsBLL()
         Dim HospitalDTO As New HospitalSettingsDto()
-        Dim objRefBLL As New ReferenceBLL
-        Dim objInvestigationBLL As New InvestigationBLL
-        Dim objDrBLL As New DoctorBLL
         Dim objmenuBLL As New MenuBLL
         Dim objpatientBLL As New PatientBLL
         Dim ConsultCount As Integer = 0
@@ -495,7 +490,6 @@ Partial Class InsAjaxRequest
 
                     End If
 
-                    Dim weblink As String = dwebdt.Rows(0).Item(0).ToString()
                     ' The icons only signal that a claim form (sfilepath) or approved files
                     ' (apprfilepath) exist; neither path is written into the markup.
                     htmlSb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(rRow("sfilepath")) = True, "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_PatientAttach' />") & "" & IIf(IsDBNull(rRow("apprfilepath")) = True, "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
@@ -813,7 +807,6 @@ Partial Class InsAjaxRequest
 
                     End If
 
-                    Dim weblink As String = dwebdt.Rows(0).Item(0).ToString()
                     htmlSb.AppendLine("<td style='width:5px'>" & IIf(IsDBNull(rRow("sfilepath")) = True, "", "<img title='Claim Form Attached' src='../img/Attach.png' style='width:16px;' id='img_SentPatientAttachement' />") & "" & IIf(IsDBNull(rRow("apprfilepath")) = True, "", "  <img title='Approved Files' src='../img/attach_grey.png' style='width:16px;' id='img_PatientAttachement' />") & "</td>")
 
 
@@ -837,9 +830,7 @@ Partial Class InsAjaxRequest
             htmlSb.AppendLine(" </div>")
 
             Dim totalcount As Integer = 0
-            Dim navPattern As String = ""
             Dim cntResult As Integer
-            Dim dtTemp1 As New DataTable
 
             htmlSb.AppendLine("         <div id='DivRightSummary' class='LGShadow Clsdisplay' >                  ")
 

@@ -30,11 +30,6 @@ Partial Public Class InsAjaxRequest
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
-#Region " Public Variables "
-    Dim _strbulder As StringBuilder
-#End Region
-
-
     Dim decimalformate As String = ""
 
     Public Sub New()
@@ -44,10 +39,6 @@ Partial Public Class InsAjaxRequest
         Dim myGenFunction As New GenFunction
         Dim objInsBll As New InsuranceBLL
         If Len(Session("UserCode")) > 0 Then
-            Dim FromDate As String = ""
-            Dim ToDate As String = ""
-            Dim account As String = ""
-            Dim SearchType As String = ""
             decimalformate = objInsBll.FormatDecimal()
             Try
                 Select Case Request("ReqType")
@@ -178,15 +169,11 @@ Partial Public Class InsAjaxRequest
 
     Private Sub Ins_PatInsurances(sWord As String, pt_no As String, Ins_Slno As String)
 
-        Dim objOpConsult As New OpConsultBLL()
         Dim dtInsDet As New DataTable
-        Dim dtResult As New DataTable()
-        Dim objcls As New ClassDbFunctions
         Dim i As Integer
         Dim myGenFunction As New GenFunction
         Dim objpatbll As New PatientBLL
         Dim objInsbal As New InsuranceBLL
-        Dim sbData As New StringBuilder()
         Dim strOutput As String = ""
         Try
             dtInsDet = objInsbal.LoadInsuranceDetails(objpatbll.PatientNumberConvert(pt_no), "")
