@@ -106,7 +106,7 @@ Partial Public Class InsAjaxRequest
             For Each dr In Claimdt.Rows
                 ProCnt = ProCnt + 1
                 strHTML.AppendLine("<tr>")
-                strHTML.AppendLine("<td align='left' style='padding-left: 7px;'>" & CStr(ProCnt) & "</td>")
+                strHTML.AppendLine("<td align='left' style='padding-left: 7px;'>" & ProCnt & "</td>")
                 If Not IsDBNull(dr("INS_POLICYNO")) Then
                     strHTML.AppendLine("<td>" & "" & HttpUtility.HtmlEncode(Convert.ToString(dr("INS_POLICYNO"))) & "</td>")
                 Else

@@ -176,8 +176,7 @@ Partial Public Class InsAjaxRequest
                     sdte = oGenFunction.GetDateString(row("SDATE"), "dd/MM/yyyy")
                     body_int.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'>" & sdte & "</td>")
                 Else
-                    Dim sdted = ""
-                    body_int.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'>" & sdted & "</td>")
+                    body_int.AppendLine("<td align='right' style='padding-right: 3%;width:7%;'></td>")
                 End If
 
                 body_int.AppendLine("</tr>")
@@ -274,8 +273,7 @@ Partial Public Class InsAjaxRequest
                 End If
                 body_int.AppendLine("<td align='right'>" & FormatNumber(CDbl(row("REJ")), 2) & "</td>")
                 body_int.AppendLine("<td></td>")
-                Dim fstatus = "ReSubmitted"
-                body_int.AppendLine("<td style='padding-right: 2%;'>" & fstatus & "</td>")
+                body_int.AppendLine("<td style='padding-right: 2%;'>ReSubmitted</td>")
                 body_int.AppendLine("</tr>")
 
             Next

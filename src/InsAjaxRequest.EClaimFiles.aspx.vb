@@ -16,10 +16,6 @@ Imports System.Text
 Partial Class InsAjaxRequest
     Inherits System.Web.UI.Page
 
-#Region "E_claim"
-
-
-#End Region
 #Region "E_claim Reports"
     ''' <summary>
     ''' Writes an HTML table of uploaded claim files with FSTATUS 1 for a date range, as one
@@ -100,8 +96,7 @@ Partial Class InsAjaxRequest
                 sb.AppendLine("<td>" & "" & "</td>")
 
                 ' Every row in this list gets the same Status text.
-                Dim type = "ReSub"
-                sb.AppendLine("<td>" & type & "</td>")
+                sb.AppendLine("<td>ReSub</td>")
                 sb.AppendLine("</tr>")
             Next
             If count = 0 Then

@@ -283,7 +283,7 @@ Partial Public Class InsAjaxRequest
                     strbulder.AppendLine("<td style='width:5px'></td>")
 
                     If Not IsDBNull(OPRow("TpaName")) Then
-                        Dim Tpaname As String = StrConv(CType(OPRow("TpaName"), String), VbStrConv.ProperCase).ToString
+                        Dim Tpaname As String = StrConv(CType(OPRow("TpaName"), String), VbStrConv.ProperCase)
                         ' TPA names longer than 7 characters show their first 7 characters
                         ' followed by "...". For example, a 12-character name shows 7 characters
                         ' plus the ellipsis. The full name is in the title tooltip. Proper case is
@@ -299,7 +299,7 @@ Partial Public Class InsAjaxRequest
                     End If
                     strbulder.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(OPRow("InsDesc")) Then
-                        Dim InsDesc As String = StrConv(CType(OPRow("InsDesc"), String), VbStrConv.ProperCase).ToString
+                        Dim InsDesc As String = StrConv(CType(OPRow("InsDesc"), String), VbStrConv.ProperCase)
                         If InsDesc.Length > 12 Then
                             strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(CType(OPRow("InsDesc"), String), VbStrConv.ProperCase)) & "'>" & HtmlText(InsDesc) & "</td>")
                         Else
@@ -313,7 +313,7 @@ Partial Public Class InsAjaxRequest
                     strbulder.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(StrConv(OPRow("PolicyName").ToString, VbStrConv.ProperCase)) & "</td>")
                     strbulder.AppendLine("<td style='width:5px'></td>")
                     class2 = ""
-                    Dim PolicyNoDta As String = StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase).ToString
+                    Dim PolicyNoDta As String = StrConv(OPRow("PolicyNo").ToString, VbStrConv.ProperCase)
                     ' Policy numbers longer than 10 characters are cut to their first 10, with no
                     ' ellipsis. The full number stays in the title. For example, a 14-character
                     ' number shows 10 characters on screen.

@@ -165,7 +165,7 @@ Partial Public Class InsAjaxRequest
                         strAgeYrs = strAgeYrs & "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
                     End If
                     If Not IsDBNull(dr("TpaName")) Then
-                        Dim strCompName = StrConv(dr("TpaName"), VbStrConv.ProperCase).ToString
+                        Dim strCompName = StrConv(dr("TpaName"), VbStrConv.ProperCase)
                         If strCompName.Length > 10 Then
                             ' TPA names over 10 characters show the first 10 plus "...", with the
                             ' full name in the title tooltip.
@@ -197,7 +197,7 @@ Partial Public Class InsAjaxRequest
                     _sbAppointment.AppendLine("<td style='width:5px'></td>")
 
                     If Not IsDBNull(dr("PolicyName")) Then
-                        Dim strPolicy = StrConv(dr("PolicyName"), VbStrConv.ProperCase).ToString
+                        Dim strPolicy = StrConv(dr("PolicyName"), VbStrConv.ProperCase)
                         If strPolicy.Length > 20 Then
                             _sbAppointment.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("PolicyName"), VbStrConv.ProperCase)) & "'>" & HtmlText(strPolicy))
                             _sbAppointment.AppendLine("</td>")
@@ -219,7 +219,7 @@ Partial Public Class InsAjaxRequest
                     _sbAppointment.AppendLine("<td  style='width:3px'></td>")
                     'GET DOCTOR NAME
                     If Not IsDBNull(dr("DoctorName")) Then
-                        Dim strDName = StrConv(dr("DoctorName"), VbStrConv.ProperCase).ToString
+                        Dim strDName = StrConv(dr("DoctorName"), VbStrConv.ProperCase)
                         If strDName.Length > 20 Then
                             ' Doctor names over 20 characters show 20 plus "...", with the full
                             ' name in the title.
@@ -413,7 +413,7 @@ Partial Public Class InsAjaxRequest
                     End If
                     _sbAppointment.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(dr("TpaName")) Then
-                        Dim strCompName = StrConv(dr("TpaName"), VbStrConv.ProperCase).ToString
+                        Dim strCompName = StrConv(dr("TpaName"), VbStrConv.ProperCase)
                         If strCompName.Length > 10 Then
                             ' Here a name over 10 characters is cut to 7 plus "...", so the
                             ' visible text stays 10 characters wide. A 15-character name shows 7
@@ -449,7 +449,7 @@ Partial Public Class InsAjaxRequest
                     End If
 
 
-                    Dim strPolicy = StrConv(dr("PolicyName").ToString, VbStrConv.ProperCase).ToString
+                    Dim strPolicy = StrConv(dr("PolicyName").ToString, VbStrConv.ProperCase)
                     If strPolicy.Length > 20 Then
                         _sbAppointment.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HtmlText(StrConv(dr("PolicyName").ToString, VbStrConv.ProperCase)) & "'>" & HtmlText(strPolicy) & "")
                         _sbAppointment.AppendLine("</td>")
@@ -462,7 +462,7 @@ Partial Public Class InsAjaxRequest
 
                     PatLink = ""
 
-                    Dim strPolicyno = StrConv(dr("PolicyNo").ToString, VbStrConv.ProperCase).ToString
+                    Dim strPolicyno = StrConv(dr("PolicyNo").ToString, VbStrConv.ProperCase)
                     If strPolicyno.Length > 10 Then
                         ' Policy numbers over 10 characters are cut to 10 with no "...", and the
                         ' full value stays in the title.
@@ -474,7 +474,7 @@ Partial Public Class InsAjaxRequest
                     _sbAppointment.AppendLine("<td style='width:4px'></td>")
                     'GET DOCTOR NAME
                     If Not IsDBNull(dr("DoctorName")) Then
-                        Dim strDName = StrConv(dr("DoctorName"), VbStrConv.ProperCase).ToString
+                        Dim strDName = StrConv(dr("DoctorName"), VbStrConv.ProperCase)
                         If strDName.Length > 20 Then
                             _sbAppointment.AppendLine("<td title='" & HtmlText(StrConv(dr("DoctorName"), VbStrConv.ProperCase)) & "'>" & HtmlText(strDName.Substring(0, 20)) & "...</td>")
                         Else

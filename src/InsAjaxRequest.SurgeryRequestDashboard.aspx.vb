@@ -149,7 +149,7 @@ Partial Class InsAjaxRequest
                         ' ProperCase turns "KNEE REPLACEMENT" into "Knee Replacement". A text over
                         ' 20 characters goes whole into the title and the cell shows the first 20
                         ' followed by "..."; a shorter one is shown in full.
-                        Dim str As String = StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase).ToString()
+                        Dim str As String = StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase)
                         If str.Length > 20 Then
                             sb.AppendLine("<td title='" & HtmlText(StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase)) & "'>" & HtmlText(str.Substring(0, 20)) & "...</td>")
                         Else
@@ -160,7 +160,7 @@ Partial Class InsAjaxRequest
                     End If
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(drPending("TPA_NAME")) Then
-                        Dim str As String = StrConv(drPending("TPA_NAME"), VbStrConv.ProperCase).ToString()
+                        Dim str As String = StrConv(drPending("TPA_NAME"), VbStrConv.ProperCase)
                         ' A TPA name over 5 characters shows its first 5 plus "..." and keeps the
                         ' full name in the title; a shorter one is shown in full.
                         If str.Length > 5 Then
@@ -173,7 +173,7 @@ Partial Class InsAjaxRequest
                     End If
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(drPending("INC_DESC")) Then
-                        Dim str As String = StrConv(drPending("INC_DESC"), VbStrConv.ProperCase).ToString()
+                        Dim str As String = StrConv(drPending("INC_DESC"), VbStrConv.ProperCase)
                         ' An insurer name over 8 characters shows its first 8 plus "..." and keeps
                         ' the full name in the title; a shorter one is shown in full.
                         If str.Length > 8 Then
@@ -252,7 +252,7 @@ Partial Class InsAjaxRequest
             dt = objInsBLL.GetSurgeryRequests(Status, "", TPA, Insurance, Doctor, dtSelectedDate, dtServiceDate, "", "")
 
             If FilterBy = "ALL" Or FilterBy = "SS" Or FilterBy = "AS" Or FilterBy = "RS" Or FilterBy = "QS" Or FilterBy = "DS" Or FilterBy = "WS" Then
-                sb.AppendLine("   <h1>Surgery List" & IIf(FilterBy = "ALL", "", "") & "</h1>")
+                sb.AppendLine("   <h1>Surgery List</h1>")
                 sb.AppendLine("   	<div id='DivOutPatListCompleted'  >")
                 sb.AppendLine("    <table width='100%' border='0' cellspacing='0' cellpadding='4' class='CommonTable' id='tblDashBoardPops'>")
                 sb.AppendLine("    <thead>")
@@ -315,7 +315,7 @@ Partial Class InsAjaxRequest
 
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(drPending("SRC_DESC")) Then
-                        Dim str As String = StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase).ToString()
+                        Dim str As String = StrConv(drPending("SRC_DESC"), VbStrConv.ProperCase)
                         ' The processed section cuts the surgery text at 22 characters with no
                         ' ellipsis. The title always carries the full text, so hovering shows the
                         ' rest.

@@ -36,7 +36,6 @@ Partial Class InsAjaxRequest
         Dim objpatientBLL As New PatientBLL
         Dim ConsultCount As Integer = 0
         Dim dtmenu As DataTable
-        Dim strPtNo As String = ""
         Dim qstr As String = ""
         Dim strMenuUrl As String
         Dim Perioddt As String
@@ -123,8 +122,7 @@ Partial Class InsAjaxRequest
 
             ' The patient filter is normalised through PatientNumberConvert before it reaches the
             ' queries.
-            strPtNo = objpatientBLL.PatientNumberConvert(ptno)
-            ptno = strPtNo
+            ptno = objpatientBLL.PatientNumberConvert(ptno)
 
             ' A converted number made up only of zeros (8 or 10 digits), or no number at all, is
             ' sent as an empty string. The queries then do not filter by patient.
@@ -256,7 +254,7 @@ Partial Class InsAjaxRequest
 
                     If Not IsDBNull(rRow("SRC_DESC")) Then
 
-                        Dim SrcName As String = StrConv(rRow("SRC_DESC"), VbStrConv.ProperCase).ToString
+                        Dim SrcName As String = StrConv(rRow("SRC_DESC"), VbStrConv.ProperCase)
                         If SrcName.Length > 20 Then
                             ' A surgery name longer than 20 characters shows its first 20 followed
                             ' by "...", with the full proper-cased name kept in the tooltip.
@@ -272,7 +270,7 @@ Partial Class InsAjaxRequest
 
                     htmlSb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(rRow("TPA_NAME")) Then
-                        Dim TPANAME1 As String = StrConv(rRow("TPA_NAME"), VbStrConv.ProperCase).ToString
+                        Dim TPANAME1 As String = StrConv(rRow("TPA_NAME"), VbStrConv.ProperCase)
                         If TPANAME1.Length > 5 Then
                             ' Same truncation rule for TPA names, cut at 5 characters. For
                             ' example, "Medassist" shows as "Medas..." with the full name in the
@@ -290,7 +288,7 @@ Partial Class InsAjaxRequest
 
                     htmlSb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(rRow("INC_DESC")) Then
-                        Dim InsName2 As String = StrConv(rRow("INC_DESC"), VbStrConv.ProperCase).ToString
+                        Dim InsName2 As String = StrConv(rRow("INC_DESC"), VbStrConv.ProperCase)
                         If InsName2.Length > 8 Then
                             ' Insurer names are cut at 8 characters. The max-width style only
                             ' limits how wide the column is drawn; the text itself is already cut
@@ -616,7 +614,7 @@ Partial Class InsAjaxRequest
 
                     If Not IsDBNull(rRow("SRC_DESC")) Then
 
-                        Dim SrcName As String = StrConv(rRow("SRC_DESC"), VbStrConv.ProperCase).ToString
+                        Dim SrcName As String = StrConv(rRow("SRC_DESC"), VbStrConv.ProperCase)
                         ' In this section the name is cut at 22 characters with no ellipsis.
                         ' Shorter names are shown in full, and the tooltip always holds the full
                         ' name.
