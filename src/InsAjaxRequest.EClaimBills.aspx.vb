@@ -27,24 +27,24 @@ Partial Public Class InsAjaxRequest
             Dim dtResubmissn As New DataTable()
             Dim oInsuranceBLL As New InsuranceBLL
             Dim body_int As New System.Text.StringBuilder
-            Dim p_date As DateTime
+            Dim dFrom As DateTime
             Dim row As DataRow
             Dim intrw As Int32 = 0
-            Dim DOB As DateTime
+            Dim dTo As DateTime
 
             ' A missing or unparsable from date falls back to today.
-            If oGenFunction.ConvertToDate(fdte, p_date, "dd/MM/yyyy") = False Then
-                p_date = DateTime.Today
+            If oGenFunction.ConvertToDate(fdte, dFrom, "dd/MM/yyyy") = False Then
+                dFrom = DateTime.Today
             End If
 
             ' A missing or unparsable to date falls back to the from date, so bad input gives a
             ' single-day range rather than an open one.
-            If Not oGenFunction.ConvertToDate(tdte, DOB, "dd/MM/yyyy") Then
-                DOB = p_date
+            If Not oGenFunction.ConvertToDate(tdte, dTo, "dd/MM/yyyy") Then
+                dTo = dFrom
             End If
-            oGenFunction.ConvertToDate(fdte, p_date, "dd/MM/yyyy")
-            oGenFunction.ConvertToDate(tdte, DOB, "dd/MM/yyyy")
-            dtResubmissn = oInsuranceBLL.GetReSubmissionEclaim(p_date, DOB, company, tpa)
+            oGenFunction.ConvertToDate(fdte, dFrom, "dd/MM/yyyy")
+            oGenFunction.ConvertToDate(tdte, dTo, "dd/MM/yyyy")
+            dtResubmissn = oInsuranceBLL.GetReSubmissionEclaim(dFrom, dTo, company, tpa)
 
             body_int.AppendLine("<div id='DivDashBoardOP' style='Height:85%;width:98%;margin-top: -1%' class='LGShadow LGBorder' >")
             body_int.AppendLine("   	<div id='DivRight1' class='Sidetab' style='display:none'   >Summary Information</div>")
@@ -114,22 +114,22 @@ Partial Public Class InsAjaxRequest
             Dim dtSub As New DataTable()
             Dim oInsuranceBLL As New InsuranceBLL
             Dim body_int As New System.Text.StringBuilder
-            Dim p_date As DateTime
+            Dim dFrom As DateTime
             Dim row As DataRow
             Dim intrw As Int32 = 0
-            Dim DOB As DateTime
+            Dim dTo As DateTime
 
-            If oGenFunction.ConvertToDate(fdte, p_date, "dd/MM/yyyy") = False Then
-                p_date = DateTime.Today
+            If oGenFunction.ConvertToDate(fdte, dFrom, "dd/MM/yyyy") = False Then
+                dFrom = DateTime.Today
             End If
 
-            If Not oGenFunction.ConvertToDate(tdte, DOB, "dd/MM/yyyy") Then
-                DOB = p_date
+            If Not oGenFunction.ConvertToDate(tdte, dTo, "dd/MM/yyyy") Then
+                dTo = dFrom
             End If
-            oGenFunction.ConvertToDate(fdte, p_date, "dd/MM/yyyy")
-            oGenFunction.ConvertToDate(tdte, DOB, "dd/MM/yyyy")
+            oGenFunction.ConvertToDate(fdte, dFrom, "dd/MM/yyyy")
+            oGenFunction.ConvertToDate(tdte, dTo, "dd/MM/yyyy")
 
-            dtSub = oInsuranceBLL.GetSubmFilesDetails(p_date, DOB)
+            dtSub = oInsuranceBLL.GetSubmFilesDetails(dFrom, dTo)
 
 
             body_int.AppendLine("<div id='DivDashBoardOP' style='Height:75%;width:99%;margin-top: -3%;margin-left: 3%;' class='LGShadow LGBorder' >")
@@ -210,8 +210,8 @@ Partial Public Class InsAjaxRequest
         Dim oGenFunction As New GenFunction
         Dim body_int As New System.Text.StringBuilder
         Dim intrw As Integer = 0
-        Dim p_datef As DateTime
-        Dim Filedate As DateTime
+        Dim dFrom As DateTime
+        Dim dTo As DateTime
         Dim oInsuranceBLL As New InsuranceBLL
         Dim dtFiles As New DataTable()
         Try
@@ -219,16 +219,16 @@ Partial Public Class InsAjaxRequest
 
             ' Same fallbacks as the other tables: a bad from date becomes today, and a bad to date
             ' becomes the from date.
-            If oGenFunction.ConvertToDate(fdte, p_datef, "dd/MM/yyyy") = False Then
-                p_datef = DateTime.Today
+            If oGenFunction.ConvertToDate(fdte, dFrom, "dd/MM/yyyy") = False Then
+                dFrom = DateTime.Today
             End If
-            If Not oGenFunction.ConvertToDate(tdte, Filedate, "dd/MM/yyyy") Then
-                Filedate = p_datef
+            If Not oGenFunction.ConvertToDate(tdte, dTo, "dd/MM/yyyy") Then
+                dTo = dFrom
             End If
-            oGenFunction.ConvertToDate(fdte, p_datef, "dd/MM/yyyy")
-            oGenFunction.ConvertToDate(tdte, Filedate, "dd/MM/yyyy")
+            oGenFunction.ConvertToDate(fdte, dFrom, "dd/MM/yyyy")
+            oGenFunction.ConvertToDate(tdte, dTo, "dd/MM/yyyy")
 
-            dtSearchResult = oInsuranceBLL.GetFileuploadedDetailsEcliam(p_datef, Filedate)
+            dtSearchResult = oInsuranceBLL.GetFileuploadedDetailsEcliam(dFrom, dTo)
             ' FSTATUS is compared as a string in the DataTable filter expression.
             Dim fileRows As DataRow() = dtSearchResult.Select("FSTATUS='1'")
             ' CopyToDataTable throws on an empty row array. Without this check, an empty result

@@ -24,7 +24,7 @@ Partial Public Class InsAjaxRequest
         Dim objPatientBLL As New PatientBLL
         Dim sbPatientInfo As StringBuilder
         Dim objSettingsBLL As SettingsBLL = New SettingsBLL()
-        Dim sDOB As String
+        Dim sAge As String
 
         objHospitalSettings = New HospitalSettingsDto
         oDT_Patient = New DataTable
@@ -38,21 +38,21 @@ Partial Public Class InsAjaxRequest
             ' An unknown patient number writes nothing at all.
             If oDT_Patient.Rows.Count = 0 Then Exit Sub
 
-            ' sDOB holds the age text, not the birth date. Zero parts are skipped, so ages of 2, 0
-            ' and 5 give "2 Years, 5 Days", and an all-zero age leaves the age div empty.
+            ' Zero parts of the age are skipped, so ages of 2, 0 and 5 give "2 Years, 5 Days",
+            ' and an all-zero age leaves the age div empty.
             If oDT_Patient.Rows(0).Item("PTN_YEARAGE") > 0 Then
-                sDOB = oDT_Patient.Rows(0).Item("PTN_YEARAGE") & " Years"
+                sAge = oDT_Patient.Rows(0).Item("PTN_YEARAGE") & " Years"
             End If
 
             If oDT_Patient.Rows(0).Item("PTN_MONTHAGE") > 0 Then
                 ' The comma goes in only when an earlier part was written.
-                If sDOB <> "" Then sDOB = sDOB & ", "
-                sDOB = sDOB & oDT_Patient.Rows(0).Item("PTN_MONTHAGE") & " Months"
+                If sAge <> "" Then sAge = sAge & ", "
+                sAge = sAge & oDT_Patient.Rows(0).Item("PTN_MONTHAGE") & " Months"
             End If
 
             If oDT_Patient.Rows(0).Item("PTN_DAYAGE") > 0 Then
-                If sDOB <> "" Then sDOB = sDOB & ", "
-                sDOB = sDOB & oDT_Patient.Rows(0).Item("PTN_DAYAGE") & " Days"
+                If sAge <> "" Then sAge = sAge & ", "
+                sAge = sAge & oDT_Patient.Rows(0).Item("PTN_DAYAGE") & " Days"
             End If
 
 
@@ -77,7 +77,7 @@ Partial Public Class InsAjaxRequest
             Else
                 sbPatientInfo.AppendLine(" <div id='lblPatDOB'>" & GetGender(oDT_Patient.Rows(0).Item("PTC_SEX")) & "</div>")
             End If
-            sbPatientInfo.AppendLine(" <div id='lblPatAge'>" & sDOB & "</div>")
+            sbPatientInfo.AppendLine(" <div id='lblPatAge'>" & sAge & "</div>")
             sbPatientInfo.AppendLine("<div id='lblPatContact' style=''>" & HttpUtility.HtmlEncode(oDT_Patient.Rows(0).Item("PTC_MOBILE").ToString) & "</div>   ")
             sbPatientInfo.AppendLine(" </div>")
             ' This uses the same photo test as the img src above. Without a photo the toolbar gets

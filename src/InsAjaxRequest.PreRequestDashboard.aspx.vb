@@ -27,7 +27,7 @@ Partial Public Class InsAjaxRequest
 
         Dim objGen As New GenFunction
         Dim objSetBll As New SettingsBLL
-        Dim hospitalBll As HospitalSettingsDto
+        Dim hospitalSettings As HospitalSettingsDto
         Dim insBll As New InsuranceBLL
         Dim strbulder As New StringBuilder
         Dim FDate As DateTime
@@ -37,7 +37,7 @@ Partial Public Class InsAjaxRequest
         Dim class2 As String = ""
         Dim dt As New DataTable
         Try
-            hospitalBll = objSetBll.GetHospitalSettings()
+            hospitalSettings = objSetBll.GetHospitalSettings()
             Dim OutPatDT As New DataTable
             ' An empty or unparseable start date falls back to today rather than failing, so the
             ' page always has a range to query.
@@ -110,7 +110,7 @@ Partial Public Class InsAjaxRequest
                     If IsDBNull(OPRow("PATIENTPHOTO")) Then
                         strbulder.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                     Else
-                        strbulder.AppendLine("<img src='" & hospitalBll.WebImagePath & "/PatientPhoto/" & HtmlText(OPRow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                        strbulder.AppendLine("<img src='" & hospitalSettings.WebImagePath & "/PatientPhoto/" & HtmlText(OPRow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
                     ' Dots are stripped from the salutation before one ". " is added. This way
                     ' "Mr." and "Mr" both render as "Mr. Name" and never "Mr.. Name".
@@ -260,7 +260,7 @@ Partial Public Class InsAjaxRequest
                     If IsDBNull(OPRow("PATIENTPHOTO")) Then
                         strbulder.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                     Else
-                        strbulder.AppendLine("<img src='" & hospitalBll.WebImagePath & "/PatientPhoto/" & HtmlText(OPRow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                        strbulder.AppendLine("<img src='" & hospitalSettings.WebImagePath & "/PatientPhoto/" & HtmlText(OPRow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
                     strbulder.AppendLine(HtmlText(OPRow("SalDesc").ToString().Replace(".", "")) & ". " & HtmlText(OPRow("PatientName")))
                     If OPRow("ExtendStatus") = "E" Then

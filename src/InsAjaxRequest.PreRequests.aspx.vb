@@ -55,10 +55,10 @@ Partial Public Class InsAjaxRequest
                 ' a null value the range starts today.
                 If (dtpastday.Rows.Count > 0 Or Not dtpastday.Rows.Count = 0) AndAlso Not IsDBNull(dtpastday.Rows(0).Item("INC_PERIODRANGE")) Then
 
-                    Dim strCurrentDate As String = IIf(IsDBNull(dtpastday.Rows(0).Item("INC_PERIODRANGE")), "", dtpastday.Rows(0).Item("INC_PERIODRANGE"))
+                    Dim periodRangeDays As String = IIf(IsDBNull(dtpastday.Rows(0).Item("INC_PERIODRANGE")), "", dtpastday.Rows(0).Item("INC_PERIODRANGE"))
                     ' The value is a day count: 7 gives today minus 7 days. A non-numeric value
                     ' makes CDbl throw, and the whole call ends in the Catch.
-                    _dtFDate = _dtFDate.AddDays(-CDbl(strCurrentDate))
+                    _dtFDate = _dtFDate.AddDays(-CDbl(periodRangeDays))
                 End If
             Else
                 ' An unparseable FromDate falls back to today rather than failing.

@@ -61,13 +61,13 @@ Partial Class InsAjaxRequest
                 ' The range is used only when at least one row exists and INC_PERIODRANGE is not
                 ' null. Otherwise the start date stays at today.
                 If (getinsperiodrange.Rows.Count > 0 Or getinsperiodrange.Rows.Count <> 0) AndAlso Not IsDBNull(getinsperiodrange.Rows(0)("INC_PERIODRANGE")) Then
-                    Dim num As Double = CDbl(IIf(IsDBNull(getinsperiodrange.Rows(0)("INC_PERIODRANGE")), "", getinsperiodrange.Rows(0)("INC_PERIODRANGE")))
-                    ' chk holds the difference as text and is compared as a number below. Example:
-                    ' day 5 with a range of 10 gives "-5", which takes the branch.
-                    Dim chk As String = FromdateUn.Day - num
-                    FromdateUn = FromdateUn.AddDays(-num)
-                    If chk < 0 Then
-                        Dim today = DateAdd(DateInterval.Day, -num, Now)
+                    Dim periodRangeDays As Double = CDbl(IIf(IsDBNull(getinsperiodrange.Rows(0)("INC_PERIODRANGE")), "", getinsperiodrange.Rows(0)("INC_PERIODRANGE")))
+                    ' dayDifference holds the difference as text and is compared as a number
+                    ' below. Example: day 5 with a range of 10 gives "-5", which takes the branch.
+                    Dim dayDifference As String = FromdateUn.Day - periodRangeDays
+                    FromdateUn = FromdateUn.AddDays(-periodRangeDays)
+                    If dayDifference < 0 Then
+                        Dim today = DateAdd(DateInterval.Day, -periodRangeDays, Now)
                         ' Formatting to dd/MM/yyyy and parsing back drops the time part of Now.
                         ' CDate reads the text using the current culture's date order.
                         FromdateUn = CDate(today.ToString("dd/MM/yyyy"))
@@ -706,45 +706,43 @@ Partial Class InsAjaxRequest
                         Tmp += "data-screen='" & HtmlText(AppRows("INC_CLOSE")) & "' "
                         Tmp += "data-tpa='" & HtmlText(AppRows("TPA_NAME")) & "' "
                         sb.AppendLine("<td class='PLink' " & Tmp & "style='width:5px'></td>")
-                        Dim pendingpro As Integer = 0
-                        Dim rejectedpro As Integer = 0
-                        Dim PendingNor As Integer = 0
-                        Dim notrequiredNor As Integer = 0
-                        Dim totalinvesti As Integer = 0
+                        Dim approvedCount As Integer = 0
+                        Dim rejectedCount As Integer = 0
+                        Dim pendingCount As Integer = 0
+                        Dim notRequiredCount As Integer = 0
+                        Dim procedureCount As Integer = 0
 
                         If AppRows("INC_CLOSE") = "N" Then
                             sb.AppendLine("<td><div title='Pending' class='Completed RowLegend'>Pending</div></td>")
                         ElseIf AppRows("INC_CLOSE") = "S" Or AppRows("INC_CLOSE") = "Y" Then
                             If Not IsDBNull(AppRows("APPROVED")) Then
-                                pendingpro = CInt(AppRows("APPROVED"))
+                                approvedCount = CInt(AppRows("APPROVED"))
                             End If
                             If Not IsDBNull(AppRows("REJECTED")) Then
-                                rejectedpro = CInt(AppRows("REJECTED"))
+                                rejectedCount = CInt(AppRows("REJECTED"))
                             End If
                             If Not IsDBNull(AppRows("PENDING")) Then
-                                PendingNor = CInt(AppRows("PENDING"))
+                                pendingCount = CInt(AppRows("PENDING"))
                             End If
                             If Not IsDBNull(AppRows("NOTREQUIRED")) Then
-                                notrequiredNor = CInt(AppRows("NOTREQUIRED"))
+                                notRequiredCount = CInt(AppRows("NOTREQUIRED"))
                             End If
-                            totalinvesti = CInt(AppRows("TOTAL"))
-                            ' pendingpro holds the APPROVED count, rejectedpro REJECTED,
-                            ' PendingNor PENDING and notrequiredNor NOTREQUIRED. Example: TOTAL 5,
-                            ' APPROVED 2, PENDING 2, REJECTED 1 gives 2+2+1 = 5, which shows
+                            procedureCount = CInt(AppRows("TOTAL"))
+                            ' Example: TOTAL 5, APPROVED 2, PENDING 2, REJECTED 1 gives 2+2+1 = 5, which shows
                             ' "Partialy Approved". Example: TOTAL 4, APPROVED 1, REJECTED 2,
                             ' NOTREQUIRED 1, PENDING 0 gives 3 = 4-1, which shows "Completed(R)".
                             ' TOTAL 0 with no APPROVED count also equals zero and shows
                             ' Completed(F).
-                            If pendingpro = totalinvesti Then
+                            If approvedCount = procedureCount Then
                                 sb.AppendLine("<td><div title='Fully Approved' class='Arrived RowLegend'>Completed(F)</div></td>")
-                            ElseIf PendingNor > 0 And (pendingpro + rejectedpro) > 0 Then
-                                If pendingpro + PendingNor + rejectedpro = totalinvesti Then
+                            ElseIf pendingCount > 0 And (approvedCount + rejectedCount) > 0 Then
+                                If approvedCount + pendingCount + rejectedCount = procedureCount Then
                                     sb.AppendLine("<td><div class='Pre-Consult_pro RowLegend'  title='Partialy Approved/Pending/Rejected' id='divLegendpart_appr' style='background: #97d0d0 !important'>Partialy Approved</div></td>")
-                                ElseIf PendingNor + rejectedpro = totalinvesti Then
+                                ElseIf pendingCount + rejectedCount = procedureCount Then
                                     sb.AppendLine("<td><div class='Pre-Consult_pro RowLegend'  title='Partialy Pending/Rejected' id='divLegendpart_rej' style='background: #c3f8f8 !important'>Partialy Rejected</div></td>")
                                 End If
-                            ElseIf PendingNor = 0 Then
-                                If (pendingpro + rejectedpro + PendingNor) = (totalinvesti - notrequiredNor) Then
+                            ElseIf pendingCount = 0 Then
+                                If (approvedCount + rejectedCount + pendingCount) = (procedureCount - notRequiredCount) Then
                                     sb.AppendLine("<td><div class='Pre-Consult_pro RowLegend' title='Partially Approved & PartiallyRejected or fully Rejected' id='divLegendpart_appr_part_rej' style='background: #90b3c7 !important'>Completed(R)</div></td>")
                                 End If
                             Else

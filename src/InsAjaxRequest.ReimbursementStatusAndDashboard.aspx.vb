@@ -369,21 +369,21 @@ Partial Public Class InsAjaxRequest
             ' Counts come from INC_CLOSE: 'N' is Pending, 'S' is Sent and 'Y' is Completed. A row
             ' with any other value is in none of the bars. For example, 3 'N', 2 'S' and 5 'Y'
             ' rows give values 3, 2 and 5.
-            Dim proa2() As DataRow = dtProcedureRequest.Select("INC_CLOSE='N'")
-            If proa2.Length > 0 Then
-                str.AppendLine("<set label='Pending' value='" & proa2.Length & "' link='http://fusioncharts.com' />")
+            Dim pendingRows() As DataRow = dtProcedureRequest.Select("INC_CLOSE='N'")
+            If pendingRows.Length > 0 Then
+                str.AppendLine("<set label='Pending' value='" & pendingRows.Length & "' link='http://fusioncharts.com' />")
             Else
                 str.AppendLine("<set label='Pending' value='0' link='http://fusioncharts.com' />")
             End If
-            Dim proa3() As DataRow = dtProcedureRequest.Select("INC_CLOSE='S'")
-            If proa3.Length > 0 Then
-                str.AppendLine("<set label='Sent' value='" & proa3.Length & "' link='http://fusioncharts.com' />")
+            Dim sentRows() As DataRow = dtProcedureRequest.Select("INC_CLOSE='S'")
+            If sentRows.Length > 0 Then
+                str.AppendLine("<set label='Sent' value='" & sentRows.Length & "' link='http://fusioncharts.com' />")
             Else
                 str.AppendLine("<set label='Sent' value='0' link='http://fusioncharts.com' />")
             End If
-            Dim proa1() As DataRow = dtProcedureRequest.Select("INC_CLOSE='Y'")
-            If proa1.Length > 0 Then
-                str.AppendLine("<set label='Completed' value='" & proa1.Length & "' link='http://fusioncharts.com' />")
+            Dim completedRows() As DataRow = dtProcedureRequest.Select("INC_CLOSE='Y'")
+            If completedRows.Length > 0 Then
+                str.AppendLine("<set label='Completed' value='" & completedRows.Length & "' link='http://fusioncharts.com' />")
             Else
                 str.AppendLine("<set label='Completed' value='0' link='http://fusioncharts.com' />")
             End If

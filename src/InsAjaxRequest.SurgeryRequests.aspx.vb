@@ -41,10 +41,10 @@ Partial Class InsAjaxRequest
         Dim Perioddt As String
         Dim dttable As DataTable
         Dim str As String
-        Dim pageid As String
-        Dim inrmenid As String
-        Dim inscmodule As String
-        Dim insmainmenu As String
+        Dim nSubMenuId As String
+        Dim moduleCode As String
+        Dim mainMenuId As String
+        Dim menuUrl As String
         Dim [cdate] As DateTime
 
         Try
@@ -136,15 +136,14 @@ Partial Class InsAjaxRequest
             ' directly with "&Access=S".
             dtmenu = objmenuBLL.GetMenuFromUniqId("PATIENT_SEARCH")
             If dtmenu.Rows.Count > 0 Then
-                pageid = IIf(IsDBNull(dtmenu.Rows(0)("NSUBMENU_ID")) = True, "", dtmenu.Rows(0)("NSUBMENU_ID"))
+                nSubMenuId = IIf(IsDBNull(dtmenu.Rows(0)("NSUBMENU_ID")) = True, "", dtmenu.Rows(0)("NSUBMENU_ID"))
 
-                inrmenid = IIf(IsDBNull(dtmenu.Rows(0)("CMODULE")) = True, "", dtmenu.Rows(0)("CMODULE"))
-                inscmodule = IIf(IsDBNull(dtmenu.Rows(0)("NMAIN_MENU")) = True, "", dtmenu.Rows(0)("NMAIN_MENU"))
-                insmainmenu = IIf(IsDBNull(dtmenu.Rows(0)("CMENU_URL")) = True, "", dtmenu.Rows(0)("CMENU_URL"))
+                moduleCode = IIf(IsDBNull(dtmenu.Rows(0)("CMODULE")) = True, "", dtmenu.Rows(0)("CMODULE"))
+                mainMenuId = IIf(IsDBNull(dtmenu.Rows(0)("NMAIN_MENU")) = True, "", dtmenu.Rows(0)("NMAIN_MENU"))
+                menuUrl = IIf(IsDBNull(dtmenu.Rows(0)("CMENU_URL")) = True, "", dtmenu.Rows(0)("CMENU_URL"))
                 ' The query values come from these columns: Nsubmenuid from NSUBMENU_ID, Submenuid
-                ' from NMAIN_MENU, and Module from CMODULE. The variable names do not match the
-                ' columns they hold, so check the column names when editing.
-                strMenuUrl = insmainmenu & "&Nsubmenuid=" & pageid & "&Submenuid=" & inscmodule & "&Module=" & inrmenid
+                ' from NMAIN_MENU, and Module from CMODULE.
+                strMenuUrl = menuUrl & "&Nsubmenuid=" & nSubMenuId & "&Submenuid=" & mainMenuId & "&Module=" & moduleCode
             End If
 
             dtSurgeryReq = Insbll.GetSurgeryRequests("P" & Status, "",
@@ -270,16 +269,16 @@ Partial Class InsAjaxRequest
 
                     htmlSb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(rRow("TPA_NAME")) Then
-                        Dim TPANAME1 As String = StrConv(rRow("TPA_NAME"), VbStrConv.ProperCase)
-                        If TPANAME1.Length > 5 Then
+                        Dim tpaName As String = StrConv(rRow("TPA_NAME"), VbStrConv.ProperCase)
+                        If tpaName.Length > 5 Then
                             ' Same truncation rule for TPA names, cut at 5 characters. For
                             ' example, "Medassist" shows as "Medas..." with the full name in the
                             ' title.
-                            htmlSb.AppendLine("<td title='" & HttpUtility.HtmlEncode(StrConv(rRow("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(TPANAME1.Substring(0, 5)) & "...</td>")
+                            htmlSb.AppendLine("<td title='" & HttpUtility.HtmlEncode(StrConv(rRow("TPA_NAME"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(tpaName.Substring(0, 5)) & "...</td>")
                         Else
 
 
-                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(TPANAME1) & "</td>")
+                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(tpaName) & "</td>")
                         End If
                     Else
 
@@ -288,17 +287,17 @@ Partial Class InsAjaxRequest
 
                     htmlSb.AppendLine("<td style='width:5px'></td>")
                     If Not IsDBNull(rRow("INC_DESC")) Then
-                        Dim InsName2 As String = StrConv(rRow("INC_DESC"), VbStrConv.ProperCase)
-                        If InsName2.Length > 8 Then
+                        Dim insuranceName As String = StrConv(rRow("INC_DESC"), VbStrConv.ProperCase)
+                        If insuranceName.Length > 8 Then
                             ' Insurer names are cut at 8 characters. The max-width style only
                             ' limits how wide the column is drawn; the text itself is already cut
                             ' here.
-                            htmlSb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(rRow("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(InsName2.Substring(0, 8)) & "...</td>")
+                            htmlSb.AppendLine("<td style='width:5px;text-overflow: ellipsis;max-width: 100px;' title='" & HttpUtility.HtmlEncode(StrConv(rRow("INC_DESC"), VbStrConv.ProperCase)) & "'>" & HttpUtility.HtmlEncode(insuranceName.Substring(0, 8)) & "...</td>")
 
                         Else
 
 
-                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(InsName2) & "</td>")
+                            htmlSb.AppendLine("<td>" & HttpUtility.HtmlEncode(insuranceName) & "</td>")
                         End If
                     Else
 
